@@ -52,7 +52,7 @@ Public Class BirthAndDeathValidator
         gender = sx
     End Sub
     Public Sub setSSN(ByVal ssn As String)
-        Dim sec As New BrateNoSecUtil.Security
+        Dim sec As New DocuProSecUtil.Security
         ' A null or empty value leaves any earlier encrypted value in place, so a reused instance
         ' can carry a number over from the previous record.
         If Not String.IsNullOrEmpty(ssn) Then

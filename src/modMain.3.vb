@@ -5,6 +5,7 @@ Imports System.Data.OleDb
 Imports System.IO
 Imports DocuProSecUtil
 Imports System.Globalization
+Imports System.Text.RegularExpressions
 
 Partial Module modMain
 
@@ -609,6 +610,122 @@ Partial Module modMain
 
         cmdSrc.Dispose()
         cmdDest.Dispose()
+
+    End Sub
+
+    ''' <summary>
+    ''' Sort order of the last party stored for the current assumed-name document.
+    ''' </summary>
+    Private iPartySort As Integer = 0
+
+    ''' <summary>
+    ''' Converts one assumed-name row. A license number that differs from the previous row's starts a
+    ''' new document, with the business as its first party and its image; every row then adds its
+    ''' owner as a further party of the current document. The license is remembered before its
+    ''' document is stored, so when that fails the license's later rows are skipped rather than
+    ''' attached to the previous document.
+    ''' </summary>
+    Public Sub ProcessAssumedNames(ByVal dr As OdbcDataReader, ByVal con As SqlConnection, ByVal currentCount As Integer, ByVal totalCount As Integer, ByVal typ As String, ByVal logs As List(Of Domain.ConversionLog))
+
+        Dim validator As DocumentsValidator
+        Dim docNumber As String = String.Empty
+        Dim newDoc As Boolean
+        Dim recDate As Date?
+        Dim folder As String
+        Dim srcRoot As String
+        ' A fresh log template, for the current license number, for each field.
+        Dim clog As Func(Of Domain.ConversionLog) = Function() New Domain.ConversionLog With {.DocNumber = docNumber, .ConversionSection = ConversionSections.AssumedNames.ToString}
+        Dim txt As Func(Of String, String) = Function(field) Cleaner.cleanText(GetDataField(dr, field), logs, clog())
+
+        Try
+            docNumber = txt(assumedNameLicNumberField)
+            UpdateStatus("Converting assumed name " & docNumber, currentCount, totalCount, False)
+            newDoc = (docNumber <> sLastDocNum)
+
+            If newDoc Then
+                sLastDocNum = docNumber
+                iLastDocID = 0
+                sLastImageFile = txt(assumedNameImageFileField)
+                ' A leading "A" or "The" is dropped from the business name, as the notes ask.
+                sLastBusName = Regex.Replace(txt(assumedNamesBusNameField), "^(A|The)\s+", String.Empty, RegexOptions.IgnoreCase)
+
+                validator = New DocumentsValidator
+                validator.setDepartmentID(GetDepartmentID(con, "Assumed Names"))
+                validator.setDocNumber(docNumber)
+                recDate = Cleaner.cleanDate(GetDataField(dr, assumedNamesRecordDateField), logs, clog())
+                validator.setRecordingDateTime(If(recDate, DateValue(defaultRecordDate)), True, logs, clog())
+                validator.setInstrumentCode(con, assumedNameDocTypeCode, True, logs, clog())
+                validator.setBook(txt(assumedNamesBookRealField))
+                validator.setPage(txt(assumedNamesPageFrameField))
+                validator.setPages(CInt(Val(txt(assumedNamesNumPagesField) & "")))
+
+                If InsertDocRecord(con, validator.Validate(logs)) > 0 Then
+                    iLastDocID = GetNewRecordID(con, "Documents")
+                    ConversionStorage.DataController.ConversionKeyProvider.StoreConversionKey(New Domain.ConversionKey With {.DocID = iLastDocID, .DocumentID = docNumber, .Department = "Assumed Names", .AttachmentID = sLastImageFile})
+                    ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(validator.ValidateDocInstrument(iLastDocID))
+                    InsertEventLogs(con, iLastDocID, docNumber, 1, 0)
+
+                    iPartySort = 0
+                    StoreAssumedNameParty(con, sLastBusName, PartiesValidator.PartyType.Grantor, txt(assumedNamesBusStreetField), txt(assumedNamesBusCityField), txt(assumedNamesBusStateField), txt(assumedNamesBusZipField), logs, clog)
+                End If
+            End If
+
+            If iLastDocID > 0 Then
+                StoreAssumedNameParty(con, Trim(Regex.Replace(txt(assumedNamesOwnerFirstField) & " " & txt(assumedNamesOwnerMiddleField) & " " & txt(assumedNamesOwnerLastField), "\s+", " ")), _
+                                      PartiesValidator.PartyType.Grantee, txt(assumedNamesOwnerStreetField), txt(assumedNamesOwnerCityField), txt(assumedNamesOwnerStateField), txt(assumedNamesOwnerZipField), logs, clog)
+
+                ' The image is converted once, with the row that started the document.
+                If newDoc AndAlso Not String.IsNullOrEmpty(sLastImageFile) Then
+                    srcRoot = My.Forms.frmMain.txtSrcImages.Text
+                    If Not srcRoot.EndsWith("\") Then srcRoot &= "\"
+                    folder = GetDataField(dr, assumedNamesImagePathField).Replace("\\192.168.1.5\", srcRoot)
+                    ProcessBDImages(con, iLastDocID, folder, Regex.Replace(sLastImageFile, "\.tif$", String.Empty, RegexOptions.IgnoreCase))
+                End If
+            End If
+
+            If logs.Any Then
+                For Each log As Domain.ConversionLog In logs
+                    log.DocID = iLastDocID
+                Next
+                ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
+                logs.Clear()
+            End If
+
+        Catch ex As Exception
+            WriteConversionLog(iLastDocID, docNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred writing assumed name record", ConversionSections.AssumedNames.ToString, EventType.Exception.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Stores a named party of the current assumed-name document, with the next sort order, and
+    ''' its address. A zip code at the end of the city ("Houston 77001-9999") is taken out, as the
+    ''' notes ask: the city becomes "Houston" and the zip "77001", in place of the zip column.
+    ''' </summary>
+    Private Sub StoreAssumedNameParty(ByVal con As SqlConnection, ByVal name As String, ByVal type As PartiesValidator.PartyType, ByVal street As String, ByVal city As String, ByVal state As String, ByVal zip As String, ByVal logs As List(Of Domain.ConversionLog), ByVal clog As Func(Of Domain.ConversionLog))
+
+        Dim party As New PartiesValidator
+        Dim address As New PartyAddressValidator
+        Dim cityZip As Match = Regex.Match(city & "", "^(.*?)[\s,]*(\d{5})(-\d{4})?$")
+
+        If String.IsNullOrEmpty(name) Then Exit Sub
+        iPartySort += 1
+        party.setDocNumber(iLastDocID)
+        party.setPartyName(name, True, logs, clog())
+        party.setPartyType(type)
+        party.setSortOrder(iPartySort)
+        ConversionStorage.DataController.Parties.StoreParty(party.Validate())
+
+        If cityZip.Success Then
+            city = cityZip.Groups(1).Value
+            zip = cityZip.Groups(2).Value
+        End If
+        address.setPartyID(GetNewRecordID(con, "Parties"))
+        address.setAddress1(street)
+        address.setCity(city)
+        address.setState(state, True, logs, clog())
+        address.setZip(zip)
+        ConversionStorage.DataController.PartyAddresses.StorePartyAddress(address.Validate(iLastDocID, clog().DocNumber))
 
     End Sub
 

@@ -54,8 +54,8 @@ Partial Module modMain
                 deptid = GetDepartmentID(conDest, "Birth")
                 valDoc.setDepartmentID(deptid)
 
-                If Not String.IsNullOrEmpty(birthIDField) Then
-                    fn = GetDataField(dr, birthIDField)
+                If Not String.IsNullOrEmpty(birthKeyField) Then
+                    fn = GetDataField(dr, birthKeyField)
                     curDoc = fn
                     currentDocNumber = fn
                     imagedirectory = fn
@@ -68,9 +68,9 @@ Partial Module modMain
 
                 Dim sDate = String.Empty
                 Dim rDate As DateTime?
-                If Not String.IsNullOrEmpty(birthFiledDateTimeField) Then
+                If Not String.IsNullOrEmpty(birthDateEnteredField) Then
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = GetDataField(dr, birthFiledDateTimeField)
+                    sDate = GetDataField(dr, birthDateEnteredField)
                     ' The source text is normalised by FormatDateString before cleanDate parses
                     ' it. A failed parse is left for cleanDate to log.
                     sDate = FormatDateString(sDate)
@@ -94,8 +94,8 @@ Partial Module modMain
                         valDoc.setNotes(rd)
                     End If
                 End If
-                If Not String.IsNullOrEmpty(birthCertBookField) Then
-                    sDate = GetDataField(dr, birthCertBookField)
+                If Not String.IsNullOrEmpty(birthBookField) Then
+                    sDate = GetDataField(dr, birthBookField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sDate = Cleaner.cleanText(sDate, logs, convLog)
                     If Not String.IsNullOrEmpty(sDate) Then
@@ -122,8 +122,8 @@ Partial Module modMain
                 ' current doc number.
                 valDoc.setInstrumentName(conDest, instname, True, logs, convLog)
 
-                If Not String.IsNullOrEmpty(birthCertBookField) Then
-                    rd = GetDataField(dr, birthCertBookField)
+                If Not String.IsNullOrEmpty(birthBookField) Then
+                    rd = GetDataField(dr, birthBookField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     rd = Cleaner.cleanText(rd, logs, convLog)
                     valDoc.setBook(rd)
@@ -134,8 +134,8 @@ Partial Module modMain
                     rd = Cleaner.cleanText(rd, logs, convLog)
                     valDoc.setPage(rd)
                 End If
-                If Not String.IsNullOrEmpty(birthVolumeField) Then
-                    rd = GetDataField(dr, birthVolumeField)
+                If Not String.IsNullOrEmpty(birthVolCertField) Then
+                    rd = GetDataField(dr, birthVolCertField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     rd = Cleaner.cleanText(rd, logs, convLog)
                     valDoc.setVolume(rd)
@@ -186,8 +186,8 @@ Partial Module modMain
                 ' the insert above to point at a real document.
                 BD.setDocID(newDocId)
                 BD.setRecordType("Birth")
-                If Not String.IsNullOrEmpty(birthLastNameField) Then
-                    sDate = GetDataField(dr, birthLastNameField)
+                If Not String.IsNullOrEmpty(birthSurNameField) Then
+                    sDate = GetDataField(dr, birthSurNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sDate = Cleaner.cleanText(sDate, logs, convLog)
                     BD.setLastName(sDate)
@@ -229,15 +229,15 @@ Partial Module modMain
                     BD.setGender(rd)
                 End If
 
-                If Not String.IsNullOrEmpty(birthDateField) Then
-                    sDate = GetDataField(dr, birthDateField)
+                If Not String.IsNullOrEmpty(birthDOBField) Then
+                    sDate = GetDataField(dr, birthDOBField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
                     t = Cleaner.cleanDate(sDate, logs, convLog)
                     BD.setBirthDate(t)
                 End If
-                If Not String.IsNullOrEmpty(birthDateField) Then
-                    sDate = GetDataField(dr, birthDateField)
+                If Not String.IsNullOrEmpty(birthDODField) Then
+                    sDate = GetDataField(dr, birthDODField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
                     t = Cleaner.cleanDate(sDate, logs, convLog)
@@ -284,10 +284,10 @@ Partial Module modMain
                 If Not String.IsNullOrEmpty(deathDateEnteredField) Then
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     deathDateText = GetDataField(dr, deathDateEnteredField)
-                    ' The text must match "yyyy-MM-dd hh:mm:ss" exactly. In this pattern "hh" is
-                    ' the 12-hour field, so only hours 01 to 12 parse. Any other text throws
-                    ' FormatException, and the whole record ends in the catch block.
-                    sDeathdate = DateTime.ParseExact(deathDateText, "yyyy-MM-dd hh:mm:ss", CultureInfo.InvariantCulture)
+                    ' The text must match "yyyy-MM-dd HH:mm:ss" exactly, with a 24-hour clock as
+                    ' in the other sections. Any other text throws FormatException, and the whole
+                    ' record ends in the catch block.
+                    sDeathdate = DateTime.ParseExact(deathDateText, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
                     valDoc.setRecordingDateTime(sDeathdate)
                 End If
 

@@ -3,6 +3,31 @@ Imports ConversionStorage.Domain
 Partial Module modMain
 
     ''' <summary>
+    ''' Reads the marriage export and hands every row to ProcessMarriageLicense with one shared log
+    ''' list. The export is read twice: once to count the rows for the progress display, then as a
+    ''' reader.
+    ''' </summary>
+    Public Sub ConvertMarriageLicenses(ByVal conSrc As Odbc.OdbcConnection, ByVal conDest As SqlClient.SqlConnection)
+        Dim cmdSrc As New Odbc.OdbcCommand("SELECT * FROM " & marriageLicensesTable, conSrc)
+        Dim daSource As New Odbc.OdbcDataAdapter(cmdSrc)
+        Dim dSource As New DataTable
+        Dim drSource As Odbc.OdbcDataReader
+        Dim logs As New List(Of ConversionLog)
+        Dim iCount As Integer = 0
+
+        daSource.Fill(dSource)
+        drSource = cmdSrc.ExecuteReader
+        While drSource.Read
+            iCount += 1
+            ProcessMarriageLicense(drSource, conDest, iCount, dSource.Rows.Count, logs)
+        End While
+
+        drSource.Close()
+        daSource.Dispose()
+        cmdSrc.Dispose()
+    End Sub
+
+    ''' <summary>
     ''' Converts one exported row into a document, conversion key, instrument, event log, license,
     ''' both marriage parties and their name index, then its images. The list ls is the caller's
     ''' shared log buffer and is emptied here.
@@ -558,7 +583,7 @@ Partial Module modMain
         If Not String.IsNullOrEmpty(startdoc) Then
             ' ODBC binds ? placeholders by position, not by name. The comparison is strictly
             ' greater, so the start document itself is skipped.
-            strWhere = " WHERE DocNumber > ?"
+            strWhere = " WHERE " & sDocNumberField & " > ?"
             cmdSrc.Parameters.AddWithValue("DocNumber", startdoc)
         ElseIf Not String.IsNullOrEmpty(timestr) Then
             ' The text "yyyy-MM-dd HH:mm:ss" sorts in date order, so a string comparison against
@@ -633,14 +658,7 @@ Partial Module modMain
             Dim strNum As String
             Dim valImage As ImagesValidator
             Dim varImage As ConversionStorage.Domain.Image
-            Dim varTotalPages As Integer
-            Dim newImage As Bitmap
-            Dim numPages As Integer
-            Dim TiffUtility As ZENRATORImaging.TIFFUtility
-            Dim varPageNumber As Integer
-            Dim outimage As ConversionStorage.Domain.Image
             Dim ifilename As String
-            Dim vimage As ImagesValidator
 
             'vertify the docnumber
             If docnumber.EndsWith("0000000") Then
@@ -749,42 +767,7 @@ Partial Module modMain
             Else
 
                 If IO.File.Exists(String.Concat(varRelativePath, varMultiPageTiff)) Then
-
-
-                    newImage = CType(Bitmap.FromFile(String.Concat(varRelativePath, varMultiPageTiff)), Bitmap)
-                    ' Counting frames along the Page dimension gives the number of pages in the
-                    ' TIFF.
-                    numPages = newImage.GetFrameCount(Imaging.FrameDimension.Page)
-
-                    TiffUtility = New ZENRATORImaging.TIFFUtility
-                    ' New page numbers continue from the value GetDocPages returns. For example,
-                    ' if it returns 3 and the TIFF has 2 frames, the pages become 0004 and 0005.
-                    varTotalPages = GlobalMethods.GetDocPages(conDest, docID) + 1
-                    TiffUtility.SplitMultiPageTiff(String.Concat(varRelativePath, varMultiPageTiff), varDocNumber, varTotalPages, varDestImagePath)
-                    For varPageNumber = varTotalPages To varTotalPages + (numPages - 1)
-                        ifilename = varDocNumber + "-" + varPageNumber.ToString().PadLeft(4, "0") + ".tif"
-                        vimage = New ImagesValidator
-                        vimage.setDocID(docID)
-                        vimage.setFileName(ifilename)
-                        vimage.setPageNumber(varPageNumber)
-                        vimage.setRelativePath(varDest)
-                        outimage = New ConversionStorage.Domain.Image()
-                        outimage = vimage.Validate()
-                        If Not IsNothing(outimage) Then
-                            'Move the image.
-                            SetAndMoveImages(outimage, varDestImagePath, newfilename, String.Concat(destPath, varDest), conDest, GlobalMethods.CopyOrMoveImage.Move)
-                        End If
-
-                    Next
-                    ' Bitmap.FromFile keeps the TIFF open until the bitmap is disposed. This must
-                    ' therefore run before the File.Delete below, or the delete fails with an
-                    ' IOException.
-                    newImage.Dispose()
-
-                    ' The source multi-page TIFF is deleted only when Move mode was chosen.
-                    If cpymv = GlobalMethods.CopyOrMoveImage.Move Then
-                        IO.File.Delete(String.Concat(varRelativePath, varMultiPageTiff))
-                    End If
+                    SplitTiffToImages(conDest, docID, String.Concat(varRelativePath, varMultiPageTiff), varDestImagePath, varDocNumber, String.Concat(destPath, varDest), varDest, cpymv)
                 End If
             End If
         Catch ex As Exception
@@ -792,6 +775,118 @@ Partial Module modMain
         End Try
 
 
+    End Sub
+
+    ''' <summary>
+    ''' Converts a birth, death, marriage or assumed-name record's multi-page TIFF, folder &amp; key &amp;
+    ''' ".tif", as ProcessImages converts a document's. A folder that is not rooted lies under the
+    ''' source image root. The pages are split beside the TIFF and filed under the document's
+    ''' department and recording date. Nothing happens when the file is missing; errors reach the
+    ''' caller.
+    ''' </summary>
+    Public Sub ProcessBDImages(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer, ByVal folder As String, ByVal key As String)
+        Dim cmd As New SqlClient.SqlCommand("SELECT DepartmentID FROM Documents WHERE DocID = @DocID", con)
+        Dim relativeFolder As String
+        Dim resourceRoot As String
+        Dim cpymv As GlobalMethods.CopyOrMoveImage
+        Dim srcRoot As String = frmMain.txtSrcImages.Text
+
+        If Not (srcRoot.EndsWith("\") OrElse srcRoot.EndsWith("/")) Then srcRoot &= "\"
+        If Not IO.Path.IsPathRooted(folder) Then folder = srcRoot & folder
+        If Not (folder.EndsWith("\") OrElse folder.EndsWith("/")) Then folder &= "\"
+        If Not IO.File.Exists(folder & key & ".tif") Then Exit Sub
+
+        cmd.Parameters.AddWithValue("@DocID", docID)
+        relativeFolder = GetDeptName(con, Val(cmd.ExecuteScalar & "")) + "\" + Format(GetRecordDate(con, docID), "yyyy\\MMM\\dd")
+        cmd.Parameters.Clear()
+        cmd.CommandText = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
+        resourceRoot = cmd.ExecuteScalar & "\Images\"
+        cmd.Dispose()
+
+        ' The same choice as ConvertImages; only Move matters here, as it deletes the source TIFF.
+        If frmMain.radMove.Checked Then
+            cpymv = GlobalMethods.CopyOrMoveImage.Move
+        ElseIf frmMain.radCopySkip.Checked Then
+            cpymv = GlobalMethods.CopyOrMoveImage.CopySkip
+        Else
+            cpymv = GlobalMethods.CopyOrMoveImage.CopyOverwrite
+        End If
+
+        SplitTiffToImages(con, docID, folder & key & ".tif", folder, key, resourceRoot & relativeFolder, relativeFolder, cpymv)
+    End Sub
+
+    ''' <summary>
+    ''' Splits sourceFile into pages named prefix-NNNN.tif in splitFolder, numbered on from the
+    ''' document's existing pages, and moves each page to destFolder with an Images row under
+    ''' relativeFolder. The source TIFF is deleted afterwards only in Move mode.
+    ''' </summary>
+    Private Sub SplitTiffToImages(ByVal conDest As SqlClient.SqlConnection, ByVal docID As Integer, ByVal sourceFile As String, ByVal splitFolder As String, ByVal prefix As String, ByVal destFolder As String, ByVal relativeFolder As String, ByVal cpymv As GlobalMethods.CopyOrMoveImage)
+        Dim newImage As Bitmap
+        Dim numPages As Integer
+        Dim TiffUtility As ZENRATORImaging.TIFFUtility
+        Dim varTotalPages As Integer
+        Dim varPageNumber As Integer
+        Dim ifilename As String
+        Dim vimage As ImagesValidator
+        Dim outimage As ConversionStorage.Domain.Image
+
+        ' Under Mono, Bitmap.FromFile needs the platform's separators; on Windows this changes
+        ' nothing.
+        newImage = CType(Bitmap.FromFile(sourceFile.Replace("\", IO.Path.DirectorySeparatorChar)), Bitmap)
+        ' Counting frames along the Page dimension gives the number of pages in the
+        ' TIFF.
+        numPages = newImage.GetFrameCount(Imaging.FrameDimension.Page)
+
+        TiffUtility = New ZENRATORImaging.TIFFUtility
+        ' New page numbers continue from the value GetDocPages returns. For example,
+        ' if it returns 3 and the TIFF has 2 frames, the pages become 0004 and 0005.
+        varTotalPages = GlobalMethods.GetDocPages(conDest, docID) + 1
+        TiffUtility.SplitMultiPageTiff(sourceFile, prefix, varTotalPages, splitFolder)
+        For varPageNumber = varTotalPages To varTotalPages + (numPages - 1)
+            ifilename = prefix + "-" + varPageNumber.ToString().PadLeft(4, "0") + ".tif"
+            vimage = New ImagesValidator
+            vimage.setDocID(docID)
+            vimage.setFileName(ifilename)
+            vimage.setPageNumber(varPageNumber)
+            vimage.setRelativePath(relativeFolder)
+            outimage = New ConversionStorage.Domain.Image()
+            outimage = vimage.Validate()
+            If Not IsNothing(outimage) Then
+                'Move the image.
+                SetAndMoveImages(outimage, splitFolder, ifilename, destFolder, conDest, GlobalMethods.CopyOrMoveImage.Move)
+            End If
+
+        Next
+        ' Bitmap.FromFile keeps the TIFF open until the bitmap is disposed. This must
+        ' therefore run before the File.Delete below, or the delete fails with an
+        ' IOException.
+        newImage.Dispose()
+
+        ' The source multi-page TIFF is deleted only when Move mode was chosen.
+        If cpymv = GlobalMethods.CopyOrMoveImage.Move Then
+            IO.File.Delete(sourceFile)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Copies (overwriting), copies unless already present, or moves (overwriting)
+    ''' sourceFolder &amp; sourceFile to destinationFolder\image.FileName, creating the folder when
+    ''' needed, then stores the Images row.
+    ''' </summary>
+    Public Sub SetAndMoveImages(ByVal image As ConversionStorage.Domain.Image, ByVal sourceFolder As String, ByVal sourceFile As String, ByVal destinationFolder As String, ByVal con As SqlClient.SqlConnection, ByVal mode As GlobalMethods.CopyOrMoveImage)
+        Dim destination As String = destinationFolder & "\" & image.FileName
+
+        IO.Directory.CreateDirectory(destinationFolder)
+        Select Case mode
+            Case GlobalMethods.CopyOrMoveImage.CopyOverwrite
+                IO.File.Copy(sourceFolder & sourceFile, destination, True)
+            Case GlobalMethods.CopyOrMoveImage.CopySkip
+                If Not IO.File.Exists(destination) Then IO.File.Copy(sourceFolder & sourceFile, destination)
+            Case Else
+                If IO.File.Exists(destination) Then IO.File.Delete(destination)
+                IO.File.Move(sourceFolder & sourceFile, destination)
+        End Select
+        ConversionStorage.DataController.Images.StoreImage(image)
     End Sub
 
 

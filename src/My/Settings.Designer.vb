@@ -58,12 +58,36 @@ Namespace My
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property DestPassword() As String
+            Get
+                Return CType(Me("DestPassword"),String)
+            End Get
+            Set
+                Me("DestPassword") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
         Public Property DestServer() As String
             Get
                 Return CType(Me("DestServer"),String)
             End Get
             Set
                 Me("DestServer") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property DestUser() As String
+            Get
+                Return CType(Me("DestUser"),String)
+            End Get
+            Set
+                Me("DestUser") = value
             End Set
         End Property
         
