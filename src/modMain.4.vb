@@ -134,7 +134,7 @@ Partial Module modMain
 
                Dim subID As Integer = GetSubID(conDest, subdiv)
                legalValidator.setNotes(subdiv)
-               legalValidator.setLot(aLot)
+               legalValidator.setLot(aLot.Trim)
                legalValidator.setBlock(block)
                legalValidator.setCustom1(unit)
                legalValidator.setCustom2(track)

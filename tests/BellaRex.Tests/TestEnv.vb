@@ -42,7 +42,7 @@ Friend Module TestEnv
         Directory.CreateDirectory(resources)
         Exec("UPDATE Options SET OptionValue = @v WHERE OptionKey = 'resource_path'", "@v", resources)
         ConversionStorage.DataController.Storage.ConnectionString = DestConnectionString
-        Dim f = My.Forms.frmMain
+        Dim f = Global.BellaRex.My.MyProject.Forms.frmMain
         f.txtSrcImages.Text = String.Empty
         f.txtStartDoc.Text = String.Empty
         f.txtDate.Text = String.Empty
@@ -51,6 +51,13 @@ Friend Module TestEnv
         f.radCopy.Checked = True
         Return resources
     End Function
+
+    ''' <summary>Adds an instrument the county system holds, unless it is there already.</summary>
+    Friend Sub EnsureInstrument(name As String)
+        If CInt(Scalar("SELECT COUNT(*) FROM Instruments WHERE Name = @n", "@n", name)) = 0 Then
+            Exec("INSERT INTO Instruments (Name, Code) VALUES (@n, '')", "@n", name)
+        End If
+    End Sub
 
     ''' <summary>Runs one section sub over fresh connections, as frmMain does.</summary>
     Friend Sub RunSection(section As Action(Of OdbcConnection, SqlConnection))
