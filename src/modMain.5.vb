@@ -560,13 +560,6 @@ Partial Module modMain
                 valBD = BD.Validate
                 DataController.BirthAndDeath.StoreBirthAndDeath(valBD)
 
-                If logs.Any = True Then
-                    For Each l As ConversionLog In logs
-                        l.DocID = newDocId
-                    Next
-                    ConversionLogProvider.StoreConversionLogs(logs)
-                End If
-
                 'Any images
                 path = frmMain.txtSrcImages.Text
                 ' The root must end in a backslash so that, after the share prefix below is
@@ -588,6 +581,15 @@ Partial Module modMain
                     End If
 
                 End If
+            End If
+            ' The person fields' log entries, of a birth or a death, are stored with this record's
+            ' DocID and cleared, so that the next record does not store them again under its own.
+            If logs.Any = True Then
+                For Each l As ConversionLog In logs
+                    l.DocID = newDocId
+                Next
+                ConversionLogProvider.StoreConversionLogs(logs)
+                logs.Clear()
             End If
         Catch ex As Exception
             ' Any exception ends this record. Rows already stored before the failure stay in

@@ -76,17 +76,6 @@ Public Class SectionTests
         Assert.Equal("Unknown Instrument", Scalar("SELECT Comment FROM ConversionLogs WHERE DocNumber = '2015-009999' AND Type = 'Error'"))
     End Sub
 
-    ''' <summary>Puts the test TIFF where the export says the image is, under a fresh source root.</summary>
-    Private Function SourceImages(ParamArray relativeFiles() As String) As String
-        Dim root As String = IO.Path.Combine(IO.Path.GetTempPath(), "bellarex-src-" & Guid.NewGuid.ToString("N"))
-        For Each f In relativeFiles
-            Dim target As String = IO.Path.Combine(root, f)
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
-            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "three.tif"), target)
-        Next
-        Global.BellaRex.My.MyProject.Forms.frmMain.txtSrcImages.Text = root
-        Return root
-    End Function
 
     Private Function PageFolder(resources As String, department As String, recorded As Date) As String
         Return IO.Path.Combine(resources, "Images", department, Format(recorded, "yyyy"), Format(recorded, "MMM"), Format(recorded, "dd"))

@@ -52,6 +52,22 @@ Friend Module TestEnv
         Return resources
     End Function
 
+    ''' <summary>
+    ''' A fresh source image root, set as the main window's txtSrcImages, holding a copy of the
+    ''' three-page test TIFF at each relative path given.
+    ''' </summary>
+    Friend Function SourceImages(ParamArray relativeFiles() As String) As String
+        Dim root As String = Path.Combine(Path.GetTempPath(), "bellarex-src-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(root)
+        For Each f In relativeFiles
+            Dim target As String = Path.Combine(root, f)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "three.tif"), target)
+        Next
+        Global.BellaRex.My.MyProject.Forms.frmMain.txtSrcImages.Text = root
+        Return root
+    End Function
+
     ''' <summary>Adds an instrument the county system holds, unless it is there already.</summary>
     Friend Sub EnsureInstrument(name As String)
         If CInt(Scalar("SELECT COUNT(*) FROM Instruments WHERE Name = @n", "@n", name)) = 0 Then
