@@ -198,7 +198,8 @@ Module GlobalMethods
     End Sub
 
     ''' <summary>
-    ''' Copies (replacing or keeping an existing destination file) or moves one image file.
+    ''' Copies (replacing or keeping an existing destination file) or moves (replacing it) one image
+    ''' file.
     ''' </summary>
     Public Sub StoreHistoricalIndexImage(ByVal source As String, ByVal destination As String, ByVal mode As CopyOrMoveImage)
         Select Case mode
@@ -207,6 +208,7 @@ Module GlobalMethods
             Case CopyOrMoveImage.CopySkip
                 If Not File.Exists(destination) Then File.Copy(source, destination)
             Case CopyOrMoveImage.Move
+                If File.Exists(destination) Then File.Delete(destination)
                 File.Move(source, destination)
         End Select
     End Sub

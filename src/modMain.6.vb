@@ -877,15 +877,7 @@ Partial Module modMain
         Dim destination As String = destinationFolder & "\" & image.FileName
 
         IO.Directory.CreateDirectory(destinationFolder)
-        Select Case mode
-            Case GlobalMethods.CopyOrMoveImage.CopyOverwrite
-                IO.File.Copy(sourceFolder & sourceFile, destination, True)
-            Case GlobalMethods.CopyOrMoveImage.CopySkip
-                If Not IO.File.Exists(destination) Then IO.File.Copy(sourceFolder & sourceFile, destination)
-            Case Else
-                If IO.File.Exists(destination) Then IO.File.Delete(destination)
-                IO.File.Move(sourceFolder & sourceFile, destination)
-        End Select
+        GlobalMethods.StoreHistoricalIndexImage(sourceFolder & sourceFile, destination, mode)
         ConversionStorage.DataController.Images.StoreImage(image)
     End Sub
 
