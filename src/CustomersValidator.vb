@@ -144,20 +144,25 @@ Public Class CustomersValidator
 
     ''' <summary>
     ''' "Y", "YES", "TRUE" and "1", in any case and with surrounding spaces ignored, mark a credit
-    ''' customer. Anything else, Nothing included, leaves the customer without credit.
+    ''' customer (in setDebit, a debit customer). Anything else, Nothing included, leaves the
+    ''' customer without credit.
     ''' </summary>
     Public Sub setCredit(ByVal value As String)
-        Select Case Trim(value & "").ToUpper()
-            Case "Y", "YES", "TRUE", "1"
-                bCredit = True
-            Case Else
-                bCredit = False
-        End Select
+        bCredit = isYes(value)
     End Sub
 
-    Public Sub setDebit(ByVal value As Boolean)
-        bDebit = value
+    Public Sub setDebit(ByVal value As String)
+        bDebit = isYes(value)
     End Sub
+
+    Private Shared Function isYes(ByVal value As String) As Boolean
+        Select Case Trim(value & "").ToUpper()
+            Case "Y", "YES", "TRUE", "1"
+                Return True
+            Case Else
+                Return False
+        End Select
+    End Function
 
     Public Sub setExternalID(ByVal value As String)
 

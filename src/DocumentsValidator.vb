@@ -438,11 +438,11 @@ Public Class DocumentsValidator
                                ByVal logTemplate As ConversionStorage.Domain.ConversionLog)
 
         ' Five characters is a plain ZIP code, and ten characters is ZIP+4 with its hyphen. With
-        ' logging enabled, any other length is cut to its first five characters. For example, an
-        ' 11-character value keeps only its first five.
+        ' logging enabled, any other length is cut to at most its first five characters. For
+        ' example, an 11-character value keeps only its first five, and a 4-digit one stays whole.
         If ReturnZip.Length <> 5 And ReturnZip.Length <> 10 Then
             If logMessage And logs IsNot Nothing And logTemplate IsNot Nothing Then
-                sReturnZip = ReturnZip.Substring(0, 5)
+                sReturnZip = Left(ReturnZip, 5)
                 logs.Add(New ConversionStorage.Domain.ConversionLog() With {
                          .DocNumber = logTemplate.DocNumber,
                          .ConversionSection = logTemplate.ConversionSection,
@@ -521,7 +521,8 @@ Public Class DocumentsValidator
 
     Public Sub setConsideration(ByVal Consideration As Decimal, ByVal value As String, d As String, l As List(Of ConversionStorage.Domain.ConversionLog))
 
-        If Not IsNothing(Consideration) Then
+        ' A default (zero) amount means the consideration comes as text in value.
+        If Consideration <> Nothing Then
             dConsideration = Consideration
         Else
             If Not String.IsNullOrEmpty(value) Then
@@ -726,10 +727,11 @@ Public Class DocumentsValidator
     End Sub
 
     Public Function Validate(ByVal l As List(Of ConversionStorage.Domain.ConversionLog)) As ConversionStorage.Domain.Document
-        ' A document without a number is not built. The caller gets Nothing and must check for it.
+        ' A document without a number, or whose recording date was never set (still
+        ' Date.MinValue), is not built. The caller gets Nothing and must check for it.
         ' Only the fields listed below are copied. The instrument, book, page and volume are built
         ' separately by ValidateDocInstrument.
-        If Not String.IsNullOrEmpty(sDocNumber) AndAlso Not IsNothing(dtRecordDateTime) Then
+        If Not String.IsNullOrEmpty(sDocNumber) AndAlso dtRecordDateTime <> Nothing Then
 
             Dim dReturn As ConversionStorage.Domain.Document
 

@@ -14,6 +14,7 @@ Module GlobalMethods
     ''' The conversion sections, used (by name) as the ConversionSection of log entries.
     ''' </summary>
     Public Enum ConversionSections
+        Subdivisions
         Instruments
         Customers
         Documents

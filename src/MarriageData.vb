@@ -424,13 +424,8 @@ Public Class MarriagePartiesValidator
     End Sub
     Public Sub setHasFelonyConviction(ByVal bHasFelonyConviction As Boolean)
 
-        ' A Boolean Nothing is False, so this throws for every value except True. A party with no
-        ' conviction must leave this setter uncalled to keep the default False.
-        If bHasFelonyConviction = Nothing OrElse bHasFelonyConviction = False Then
-            Throw New ArgumentNullException
-        Else
-            HasFelonyConviction = bHasFelonyConviction
-        End If
+        ' A Boolean is never Nothing, so both answers are stored as given.
+        HasFelonyConviction = bHasFelonyConviction
 
     End Sub
 
@@ -558,7 +553,7 @@ Public Class MarriagePartyParentsValidator
     Private Location As String = ""
     Private Address As String = ""
     Private City As String = ""
-    Private State As Integer = 0
+    Private State As String = ""
     Private Zip As String = ""
 
     Public Sub setPartyID(ByVal iPartyID As Integer)

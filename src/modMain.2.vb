@@ -174,15 +174,18 @@ Module modMain
         ' returns True and before the next Read. Exceptions from reading or validating a row are
         ' not caught in this loop and end the conversion of the remaining rows. Only store
         ' failures are caught, inside InsertSubdivision.
-        Do While rd.Read
-            ProcessSubdivisions(rd, conDest)
-        Loop
+        Try
+            Do While rd.Read
+                ProcessSubdivisions(rd, conDest)
+            Loop
 
-        ' The reader is closed before the commands are disposed, and the connections stay open for
-        ' the caller.
-        rd.Close()
-        cmdins.Dispose()
-        cmd.Dispose()
+        Finally
+            ' The reader is closed before the commands are disposed, also when a row throws, and
+            ' the connections stay open for the caller.
+            rd.Close()
+            cmdins.Dispose()
+            cmd.Dispose()
+        End Try
 
     End Sub
 
@@ -220,7 +223,7 @@ Module modMain
         Try
             ConversionStorage.DataController.Subdivisions.StoreSubdivision(s)
         Catch ex As Exception
-            WriteConversionLog(0, String.Empty, String.Empty, String.Empty, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty), "Exception occurred writing subdivision", ConversionSections.Customers.ToString(), EventType.[Exception].ToString())
+            WriteConversionLog(0, String.Empty, String.Empty, String.Empty, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty), "Exception occurred writing subdivision", ConversionSections.Subdivisions.ToString(), EventType.[Exception].ToString())
         End Try
     End Sub
 

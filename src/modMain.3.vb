@@ -97,7 +97,7 @@ Partial Module modMain
             Dim cust_debit As String = GlobalMethods.GetDataField(dr, "DebitCustomer")
             clog = New Domain.ConversionLog With {.ConversionSection = GlobalMethods.ConversionSections.Customers.ToString}
             cust_debit = Cleaner.cleanText(cust_debit, logs, clog)
-            validator.setDebit(False)
+            validator.setDebit(cust_debit)
 
             '.ExternalID
             Dim cust_extID As String = GlobalMethods.GetDataField(dr, "CustomerCode")
@@ -119,6 +119,8 @@ Partial Module modMain
 
         Catch ex As Exception
             WriteConversionLog(0, String.Empty, String.Empty, String.Empty, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred processing customer record for " & custName, ConversionSections.Customers.ToString, EventType.Exception.ToString)
+            ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End Try
 
     End Sub
@@ -530,6 +532,10 @@ Partial Module modMain
 
         Catch ex As Exception
             WriteConversionLog(docId, clog.DocNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred creating document record", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Exception.ToString)
+            ' The failed record's own entries are stored too, with DocID 0, and cleared, so that
+            ' the next record does not store them under its ID.
+            ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End Try
 
     End Sub
@@ -693,6 +699,8 @@ Partial Module modMain
 
         Catch ex As Exception
             WriteConversionLog(iLastDocID, docNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred writing assumed name record", ConversionSections.AssumedNames.ToString, EventType.Exception.ToString)
+            ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End Try
 
     End Sub

@@ -106,7 +106,7 @@ Partial Module modMain
            currentlog.DocNumber = myDocNumber
 
            Dim docID As Integer
-           If docNumber.Equals("00000000000") Then
+           If GetDataField(dr, sDocNumberField).Equals("00000000000") Then
                docID = GetDocID(conDest, book, page)
            Else
 

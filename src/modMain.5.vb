@@ -593,8 +593,11 @@ Partial Module modMain
             End If
         Catch ex As Exception
             ' Any exception ends this record. Rows already stored before the failure stay in
-            ' place, and newDocId is 0 if the failure came before the insert.
-            WriteConversionLog(newDocId, curDoc, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred writing death record", "Death", EventType.Exception.ToString)
+            ' place, and newDocId is 0 if the failure came before the insert. The record's own
+            ' pending log entries are stored too and cleared, so the next record does not take them.
+            WriteConversionLog(newDocId, curDoc, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), "Exception occurred writing " & LCase(typ) & " record", typ, EventType.Exception.ToString)
+            ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End Try
 
     End Sub

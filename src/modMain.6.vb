@@ -521,6 +521,8 @@ Partial Module modMain
             Dim docNum As String = String.Empty
             WriteConversionLog(varDocID, docNum, String.Empty, String.Empty, ex.Message, If(IsNothing(ex.InnerException), String.Empty, ex.InnerException.ToString), _
                                    "Exception occurred writing marriage record", "Marriage", GlobalMethods.EventType.Exception.ToString())
+            ConversionLogProvider.StoreConversionLogs(ls)
+            ls.Clear()
         End Try
 
     End Sub
@@ -615,6 +617,7 @@ Partial Module modMain
 
             ProcessImages(dr, conDest, cmdDest, srcPath, resPath, cpyMv, count, totalCount)
         Loop
+        dr.Close()
         cmdSrc.Dispose()
         cmdDest.Dispose()
 
@@ -771,7 +774,8 @@ Partial Module modMain
                 End If
             End If
         Catch ex As Exception
-
+            WriteConversionLog(0, currentDocnumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString), _
+                               "Exception occurred converting images", ConversionSections.Images.ToString, EventType.Exception.ToString)
         End Try
 
 
@@ -837,30 +841,33 @@ Partial Module modMain
         ' TIFF.
         numPages = newImage.GetFrameCount(Imaging.FrameDimension.Page)
 
-        TiffUtility = New ZENRATORImaging.TIFFUtility
-        ' New page numbers continue from the value GetDocPages returns. For example,
-        ' if it returns 3 and the TIFF has 2 frames, the pages become 0004 and 0005.
-        varTotalPages = GlobalMethods.GetDocPages(conDest, docID) + 1
-        TiffUtility.SplitMultiPageTiff(sourceFile, prefix, varTotalPages, splitFolder)
-        For varPageNumber = varTotalPages To varTotalPages + (numPages - 1)
-            ifilename = prefix + "-" + varPageNumber.ToString().PadLeft(4, "0") + ".tif"
-            vimage = New ImagesValidator
-            vimage.setDocID(docID)
-            vimage.setFileName(ifilename)
-            vimage.setPageNumber(varPageNumber)
-            vimage.setRelativePath(relativeFolder)
-            outimage = New ConversionStorage.Domain.Image()
-            outimage = vimage.Validate()
-            If Not IsNothing(outimage) Then
-                'Move the image.
-                SetAndMoveImages(outimage, splitFolder, ifilename, destFolder, conDest, GlobalMethods.CopyOrMoveImage.Move)
-            End If
+        Try
+            TiffUtility = New ZENRATORImaging.TIFFUtility
+            ' New page numbers continue from the value GetDocPages returns. For example,
+            ' if it returns 3 and the TIFF has 2 frames, the pages become 0004 and 0005.
+            varTotalPages = GlobalMethods.GetDocPages(conDest, docID) + 1
+            TiffUtility.SplitMultiPageTiff(sourceFile, prefix, varTotalPages, splitFolder)
+            For varPageNumber = varTotalPages To varTotalPages + (numPages - 1)
+                ifilename = prefix + "-" + varPageNumber.ToString().PadLeft(4, "0") + ".tif"
+                vimage = New ImagesValidator
+                vimage.setDocID(docID)
+                vimage.setFileName(ifilename)
+                vimage.setPageNumber(varPageNumber)
+                vimage.setRelativePath(relativeFolder)
+                outimage = New ConversionStorage.Domain.Image()
+                outimage = vimage.Validate()
+                If Not IsNothing(outimage) Then
+                    'Move the image.
+                    SetAndMoveImages(outimage, splitFolder, ifilename, destFolder, conDest, GlobalMethods.CopyOrMoveImage.Move)
+                End If
 
-        Next
-        ' Bitmap.FromFile keeps the TIFF open until the bitmap is disposed. This must
-        ' therefore run before the File.Delete below, or the delete fails with an
-        ' IOException.
-        newImage.Dispose()
+            Next
+        Finally
+            ' Bitmap.FromFile keeps the TIFF open until the bitmap is disposed, also when the split
+            ' or a move throws. This must therefore run before the File.Delete below, or the
+            ' delete fails with an IOException.
+            newImage.Dispose()
+        End Try
 
         ' The source multi-page TIFF is deleted only when Move mode was chosen.
         If cpymv = GlobalMethods.CopyOrMoveImage.Move Then

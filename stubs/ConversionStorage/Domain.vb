@@ -211,7 +211,7 @@ Namespace ConversionStorage.Domain
     End Class
 
     ''' <summary>
-    ''' One parent of a marriage party. POB and State are state ids.
+    ''' One parent of a marriage party. POB is a state id; State is the state as given.
     ''' </summary>
     Public Class MarriagePartyParent
         Public Property PartyID As Integer
@@ -225,7 +225,7 @@ Namespace ConversionStorage.Domain
         Public Property Location As String
         Public Property Address As String
         Public Property City As String
-        Public Property State As Integer
+        Public Property State As String
         Public Property Zip As String
     End Class
 

@@ -161,6 +161,8 @@ Public Class RuleTests
 
         Dim logs As New List(Of ConversionLog)
         v.setDocNumber(New String("9"c, 20))
+        ' Nor without a recording date, which the datetime column could not take.
+        Assert.Null(v.Validate(Nothing))
         v.setRecordingDateTime(New Date(1700, 3, 1), True, logs, template())
         Dim d = v.Validate(logs)
         Assert.Equal(New String("9"c, 20), d.DocNum)
@@ -170,9 +172,10 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub Document_return_zip_is_5_or_10_and_notes_append_lines()
+    Public Sub Document_return_zip_is_5_or_10_notes_append_lines_and_consideration_may_come_as_text()
         Dim v As New DocumentsValidator
         v.setDocNumber("D-1")
+        v.setRecordingDateTime(#1/5/2015#)
         v.setReturnZip("78701-1234")
         Assert.Equal("78701-1234", v.Validate(Nothing).ReturnZip)
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() v.setReturnZip("7870"))
@@ -180,10 +183,18 @@ Public Class RuleTests
         v.setReturnZip("787011", True, logs, template())
         Assert.Equal("78701", v.Validate(Nothing).ReturnZip)
         Assert.Equal("787011", Assert.Single(logs).OriginalValue)
+        v.setReturnZip("7870", True, logs, template())
+        Assert.Equal("7870", v.Validate(Nothing).ReturnZip)
+        Assert.Equal("7870", logs(1).OriginalValue)
 
         v.setNotes("A")
         v.setNotes("B")
         Assert.Equal("A" & Environment.NewLine & "B", v.Validate(Nothing).Notes)
+
+        v.setConsideration(0D, "1500.50", "D-1", logs)
+        Assert.Equal(1500.5D, v.Validate(Nothing).Consideration)
+        v.setConsideration(20D, "1500.50", "D-1", logs)
+        Assert.Equal(20D, v.Validate(Nothing).Consideration)
     End Sub
 
     <Fact>
@@ -248,6 +259,22 @@ Public Class RuleTests
         bd.setMotherName(New String("m"c, 100))
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() bd.setMotherName(New String("m"c, 101)))
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() bd.setFatherName(New String("f"c, 101)))
+    End Sub
+
+    <Fact>
+    Public Sub Marriage_party_felony_answer_and_parent_state_are_stored_as_given()
+        Dim mp As New MarriagePartiesValidator
+        mp.setLicenseID(1)
+        mp.setHasFelonyConviction(True)
+        Assert.True(mp.Validate().HasFelonyConviction)
+        mp.setHasFelonyConviction(False)
+        Assert.False(mp.Validate().HasFelonyConviction)
+
+        Dim parent As New MarriagePartyParentsValidator
+        parent.setPartyID(1)
+        parent.setState("TX")
+        Assert.Equal("TX", parent.Validate().State)
+        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() parent.setState(New String("s"c, 11)))
     End Sub
 
 End Class

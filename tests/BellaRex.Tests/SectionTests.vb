@@ -25,9 +25,26 @@ Public Class SectionTests
         Assert.Equal("", Scalar("SELECT Code FROM Instruments WHERE Name = 'Deed of Trust'"))
     End Sub
 
+    <Fact>
+    Public Sub Customer_row_keeps_its_credit_and_debit_answers()
+        Fresh()
+        Exec("DELETE FROM Customers")
+        WriteExport("customers.csv", "Name,Address1,Address2,City,State,Zip,Phone,Fax,EMail,Contact,CreditCustomer,DebitCustomer,CustomerCode", "Acme,,,,TX,,,,,,N,Y,AC1")
+
+        RunSection(Sub(src, dest)
+                       Using cmd As New Odbc.OdbcCommand("SELECT * FROM customers.csv", src), dr = cmd.ExecuteReader()
+                           dr.Read()
+                           modMain.ProcessCustomers(dr, dest, 1, 1, New List(Of ConversionStorage.Domain.ConversionLog))
+                       End Using
+                   End Sub)
+
+        Assert.Equal(New Object() {"Acme", False, True}, Rows("SELECT CustName, Credit, Debit FROM Customers").Single())
+    End Sub
+
     ''' <summary>
-    ''' Three exported documents: an old-style number rebuilt from publicidold, a new-style number,
-    ''' and a style that Instrument Mapping.csv does not list.
+    ''' Four exported documents: an old-style number rebuilt from publicidold, a new-style number,
+    ''' and two with a style that Instrument Mapping.csv does not list, one of them numbered all
+    ''' zeros with the second one's book and page.
     ''' </summary>
     Private Sub ExportDocuments()
         EnsureInstrument("Deed")
@@ -35,7 +52,8 @@ Public Class SectionTests
         WriteExport("onyxExport.csv", "publicid,instrumentnumber,instrumentdate,filedate,bookreel,pageframe,accountcode,plus,mailname,address,city,state,zip,style,pages,publicidold,imagedirectory,subdivision,lot,block,unit,track",
                     "P1,20150000000,2015-01-02 00:00:00,2015-01-05 10:30:00,B1,P1,AC,,John Doe,1 Main St,Houston,TX,77001,WD,3,123,\\192.168.1.5\img\,Oak Hills,""1 & 2, 3"",A,U1,T1",
                     "P2,20151001234,2015-02-02 00:00:00,2015-02-03 14:00:00,B2,P2,AC,,Jane Roe,2 Elm St,Austin,TX,,WD,2,456,\\192.168.1.5\img\,,,,,",
-                    "P3,20151009999,2015-03-02 00:00:00,2015-03-03 09:00:00,B3,P3,AC,,Ann Poe,3 Oak St,Dallas,TX,75001,XX,1,789,\\192.168.1.5\img\,,7,,,")
+                    "P3,20151009999,2015-03-02 00:00:00,2015-03-03 09:00:00,B3,P3,AC,,Ann Poe,3 Oak St,Dallas,TX,75001,XX,1,789,\\192.168.1.5\img\,,7,,,",
+                    "P4,00000000000,2015-04-02 00:00:00,2015-04-03 09:00:00,B2,P2,AC,,Al Fox,4 Ash St,Waco,TX,76701,XX,1,4,\\192.168.1.5\img\,,9,,,")
     End Sub
 
     <Fact>
@@ -72,8 +90,10 @@ Public Class SectionTests
         Dim legals = Rows("SELECT LegalSort, Lot, Block, Notes, Custom1, Custom2 FROM Legals WHERE DocID = @d ORDER BY LegalSort", "@d", docID)
         Assert.Equal({"1 1", "2 2", "3 3"}, legals.Select(Function(r) r(0) & " " & r(1)))
         Assert.Equal({"A", "Oak Hills", "U1", "T1"}, legals(2).Skip(2).Select(Function(v) CStr(v)))
-        Assert.Equal(3, CInt(Scalar("SELECT COUNT(*) FROM Legals")))
+        Assert.Equal(4, CInt(Scalar("SELECT COUNT(*) FROM Legals")))
         Assert.Equal("Unknown Instrument", Scalar("SELECT Comment FROM ConversionLogs WHERE DocNumber = '2015-009999' AND Type = 'Error'"))
+        ' An all-zero number is found by its book and page.
+        Assert.Equal("9", Scalar("SELECT l.Lot FROM Legals l JOIN ConversionKeys k ON k.DocID = l.DocID WHERE k.DocumentID = '2015-001234'"))
     End Sub
 
 
@@ -87,6 +107,7 @@ Public Class SectionTests
         ExportDocuments()
         RunSection(AddressOf modMain.ConvertDocuments)
         Dim root As String = SourceImages("img/P1.tif", "img/P3.tif")
+        IO.File.WriteAllText(IO.Path.Combine(root, "img", "P2.tif"), "not a TIFF")
         Global.BellaRex.My.MyProject.Forms.frmMain.radMove.Checked = True
 
         RunSection(AddressOf modMain.ConvertImages)
@@ -104,6 +125,8 @@ Public Class SectionTests
         ' Moved: the multi-page source is gone; the row without a converted document is logged.
         Assert.False(IO.File.Exists(IO.Path.Combine(root, "img", "P1.tif")))
         Assert.Equal("Document not found", Scalar("SELECT Type FROM ConversionLogs WHERE Comment = 'Unable to identify document for image P3'"))
+        ' An image that fails to convert is logged against its document.
+        Assert.Equal("Exception", Scalar("SELECT Type FROM ConversionLogs WHERE DocNumber = '2015-001234' AND ConversionSection = 'Images'"))
     End Sub
 
     <Fact>
