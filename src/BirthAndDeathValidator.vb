@@ -40,7 +40,6 @@ Public Class BirthAndDeathValidator
             Throw New ArgumentOutOfRangeException("MotherName", "MotherName must be 100 characters or fewer")
         End If
         motherName = nm
-        motherName = nm
     End Sub
     Public Sub setFatherName(ByVal nm As String)
         If nm.Length > 100 Then

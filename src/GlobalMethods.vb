@@ -138,10 +138,6 @@ Module GlobalMethods
         Return CInt(Val(execScalar(con, "SELECT DocID FROM DocumentInstruments WHERE Book = @p0 AND Page = @p1", book, page) & ""))
     End Function
 
-    Public Function GetSubID(ByVal con As SqlConnection, ByVal name As String) As Integer
-        Return CInt(Val(execScalar(con, "SELECT SubdivisionID FROM Subdivisions WHERE UPPER(Name) = UPPER(@p0)", name) & ""))
-    End Function
-
     ''' <summary>
     ''' The highest LegalSort among the document's legals, 0 when it has none.
     ''' </summary>

@@ -30,7 +30,6 @@ Partial Module modMain
         Dim valDoc As DocumentsValidator
         Dim valBD As Domain.BirthAndDeath
         Dim currentDocNumber As String
-        Dim imagelist As String()
         Dim fn As String
         Dim rd As String
         Dim deptid As Integer
@@ -255,14 +254,12 @@ Partial Module modMain
                     sDate = Cleaner.cleanText(sDate, logs, convLog)
                     BD.setCounty(sDate)
                 End If
-                valBD = New Domain.BirthAndDeath
                 valBD = BD.Validate
                 DataController.BirthAndDeath.StoreBirthAndDeath(valBD)
 
                 If Not String.IsNullOrEmpty("BirthCert Number") Then
                     fn = GetDataField(dr, "BirthCert Number")
                     If Not String.IsNullOrEmpty(fn) Then
-                        imagelist = fn.Split(Chr(253))
                         ' Images for births come from the relative folder "<typ>\<raw birth id>",
                         ' for example "Birth\12345", and are linked only when the field has a
                         ' value.
@@ -556,7 +553,6 @@ Partial Module modMain
                     sDate = Cleaner.cleanText(sDate, logs, convLog)
                     BD.setCounty(sDate)
                 End If
-                valBD = New Domain.BirthAndDeath
                 valBD = BD.Validate
                 DataController.BirthAndDeath.StoreBirthAndDeath(valBD)
 

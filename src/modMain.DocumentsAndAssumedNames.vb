@@ -293,7 +293,6 @@ Partial Module modMain
             imgValidator.setFileName(newFileName)
             imgValidator.setRelativePath(relativePath)
             imgValidator.setPageNumber(pageNumber)
-            img = New Domain.HistoricalIndexImage
             img = imgValidator.Validate()
             ConversionStorage.DataController.HistoricalIndexImages.StoreHistoricalIndexImage(img)
         End If
@@ -313,7 +312,6 @@ Partial Module modMain
         Dim cmdSrc As New OdbcCommand
         Dim cmdDest As New SqlCommand
         Dim currentCount As Integer
-        Dim txtCustomers As String
         Dim ttlRecs As Integer
         Dim drCnt As New OdbcDataAdapter
         Dim SQL As String
@@ -321,9 +319,6 @@ Partial Module modMain
         Dim dt As New DataTable
         Dim instMap As Dictionary(Of String, String)
         Dim logs As New List(Of Domain.ConversionLog)
-
-        txtCustomers = My.Forms.frmMain.txtStartDoc.Text & ""
-        SQL = String.Empty
 
         cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
@@ -344,9 +339,6 @@ Partial Module modMain
         End While
 
         dr.Close()
-
-
-        SQL = "WHERE instrumentnumber <> '00000000000' "
 
         ' DISTINCT removes identical export rows, and the publicid filter drops any row that
         ' repeats the header text. Ordering by instrumentnumber sets the conversion order.
@@ -387,14 +379,12 @@ Partial Module modMain
         Dim returnCity As String
         Dim returnName As String
         Dim returnAdd As String
-        Dim contactID As String
         Dim sDocNumber As String
         Dim instrumentDate As String
         Dim fileDate As String
         Dim sDocInstrumentDate As Date
         Dim sDateFiled As Date
         Dim sPage As String
-        Dim sPlus As String
         Dim instrumentname As String
         Dim imgFileName As String
         Dim newDocNumber As String
@@ -424,8 +414,6 @@ Partial Module modMain
             book = GetDataField(dr, "bookreel")
             sPage = GetDataField(dr, "pageframe")
             accountCode = GetDataField(dr, "publicidold")
-            sPlus = GetDataField(dr, "plus")
-            contactID = GetDataField(dr, "accountcode")
 
             setDepartmentID(validator, conDest)
 

@@ -20,8 +20,6 @@ Partial Module modMain
        Dim lTotalRecords As Int32 = 0
 
        'connect
-       Dim prevkey As String
-       Dim tempindex As Integer
        cmdSrc.Connection = conSrc
        cmdDest.Connection = conDest
 
@@ -36,9 +34,6 @@ Partial Module modMain
        lTotalRecords = dSource.Rows.Count
        drSource = cmdSrc.ExecuteReader
 
-       prevkey = ""
-
-       tempindex = 0
        While drSource.Read
            lCur += 1
            ProcessLegalRecords(drSource, conDest, lCur, lTotalRecords)
@@ -132,13 +127,11 @@ Partial Module modMain
                    currentlog.DocID = docID
                End If
 
-               Dim subID As Integer = GetSubID(conDest, subdiv)
                legalValidator.setNotes(subdiv)
                legalValidator.setLot(aLot.Trim)
                legalValidator.setBlock(block)
                legalValidator.setCustom1(unit)
                legalValidator.setCustom2(track)
-               newLegal = New Legal
                newLegal = legalValidator.Validate()
                ' Runs once per lot, and every lot of a source row reports the same position.
                UpdateStatus("Converting legals for doc " & currentlog.DocNumber, cur, tot, False)

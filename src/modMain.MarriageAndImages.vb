@@ -46,10 +46,8 @@ Partial Module modMain
             Dim partyValidator As MarriagePartiesValidator
             Dim varPartyName As String
             Dim outparty2 As ConversionStorage.Domain.MarriageParty
-            Dim varParty2ID As Integer
             Dim varLicenseID As Integer
             Dim partyValidator1 As MarriagePartiesValidator
-            Dim varPartyID As Integer
             Dim varImageRootPath As String
             Dim varSrcPath As String
             Dim outlicense As ConversionStorage.Domain.MarriageLicense
@@ -108,7 +106,6 @@ Partial Module modMain
             'Marriage License Date
             If Not String.IsNullOrEmpty(marriageAppDateField) Then
                 varAppDate = GetDataField(dr, marriageAppDateField)
-                outdateapp = Nothing
                 ' The text must match this exact format, or a FormatException aborts the record
                 ' before the document insert. The one date fills the application, issue, recorded
                 ' and recording dates.
@@ -177,7 +174,6 @@ Partial Module modMain
             'marriageDate
             If Not String.IsNullOrEmpty(marriageDateField) Then
                 varLicenseDate = GetDataField(dr, marriageDateField)
-                outdate = Nothing
                 ' The marriage date is date-only, unlike the application date above, which
                 ' includes a time.
                 outdate = Date.ParseExact(varLicenseDate, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
@@ -224,7 +220,6 @@ Partial Module modMain
             licenseValidator.setResidenceZip(varResidenceZip)
 
             licenselist = New List(Of ConversionStorage.Domain.MarriageLicense)
-            outlicense = New ConversionStorage.Domain.MarriageLicense()
             outlicense = licenseValidator.Validate()
             licenselist.Add(outlicense)
             ConversionStorage.DataController.MarriageLicense.StoreLicenses(licenselist)
@@ -273,7 +268,6 @@ Partial Module modMain
             'DOB
             If Not String.IsNullOrEmpty(marriageParty2DOBField) Then
                 varDOB = GetDataField(dr, marriageParty2DOBField)
-                outdate = Nothing
                 outdate = Date.ParseExact(varDOB, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
                 partyValidator.setDOB(outdate)
 
@@ -345,12 +339,10 @@ Partial Module modMain
                 partyValidator.setProofDescription(varProofDoc)
             End If
 
-            Dim param2 As New ConversionStorage.Domain.MarriageParty()
+            Dim param2 As ConversionStorage.Domain.MarriageParty
             param2 = partyValidator.Validate()
             partyList.Add(param2)
             ConversionStorage.DataController.MarriageParty.StoreMarriageParties(partyList)
-
-            varParty2ID = GetNewRecordID(conDest, "MarriageParties")
 
             ' The list is cleared so the party 1 store call below does not write party 2 a second
             ' time.
@@ -405,7 +397,6 @@ Partial Module modMain
             'DOB
             If Not String.IsNullOrEmpty(marriageParty1DOBField) Then
                 varDOB = GetDataField(dr, marriageParty1DOBField)
-                outdate = Nothing
                 outdate = Date.ParseExact(varDOB, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
                 partyValidator1.setDOB(outdate)
 
@@ -477,12 +468,9 @@ Partial Module modMain
                 partyValidator1.setProofDescription(varProofDoc)
             End If
 
-            outparty2 = New ConversionStorage.Domain.MarriageParty()
             outparty2 = partyValidator1.Validate()
             partyList.Add(outparty2)
             ConversionStorage.DataController.MarriageParty.StoreMarriageParties(partyList)
-
-            varPartyID = GetNewRecordID(conDest, "MarriageParties")
 
             If varDocID > 0 Then
                 ' MiddleName is guarded against Nothing but Suffix is not. An empty middle name
@@ -518,8 +506,7 @@ Partial Module modMain
         Catch ex As Exception
             ' The exception is logged with the DocID reached so far, 0 if it failed before the
             ' insert. The sub then returns normally so the caller can move to the next row.
-            Dim docNum As String = String.Empty
-            WriteConversionLog(varDocID, docNum, String.Empty, String.Empty, ex.Message, If(IsNothing(ex.InnerException), String.Empty, ex.InnerException.ToString), _
+            WriteConversionLog(varDocID, String.Empty, String.Empty, String.Empty, ex.Message, If(IsNothing(ex.InnerException), String.Empty, ex.InnerException.ToString), _
                                    "Exception occurred writing marriage record", "Marriage", GlobalMethods.EventType.Exception.ToString())
             ConversionLogProvider.StoreConversionLogs(ls)
             ls.Clear()
@@ -638,14 +625,7 @@ Partial Module modMain
 
         Try
             Dim sImageFile As String = GetDataField(dr, sImageFileField)
-            Dim varDocYear As String
             Dim docnumber As String = GetDataField(dr, sDocNumberField)
-
-            Dim varBookReel As String = GetDataField(dr, "bookreel")
-            Dim varPageFrame As String = GetDataField(dr, "pageframe")
-            Dim lngPageCount As Integer = Val(GetDataField(dr, deathPageCountField) & "")
-            Dim varRootPath As String = GetDataField(dr, "imagedirectory")
-
 
             Dim varDocNumber As String = String.Empty
             Dim varOldDocNumber As String
@@ -678,7 +658,6 @@ Partial Module modMain
             End If
 
 
-            varDocYear = String.Empty
             currentDocnumber = varDocNumber
 
             'Get the DocID
@@ -743,7 +722,7 @@ Partial Module modMain
                 For tempNum = 1 To pages
                     strNum = tempNum
                     'create the image file name
-                    newfilename = sImageFile + "-" + strNum.ToString().PadLeft(4, "0") + ".tif"
+                    newfilename = sImageFile + "-" + strNum.PadLeft(4, "0") + ".tif"
                     ifilename = varDocNumber + "-" + strNum.PadLeft(4, "0") + ".tif"
 
                     dirLast = New IO.DirectoryInfo(varDestImagePath)
@@ -754,7 +733,6 @@ Partial Module modMain
                         valImage.setFileName(ifilename)
                         valImage.setPageNumber(tempNum)
                         valImage.setRelativePath(varDest)
-                        varImage = New ConversionStorage.Domain.Image
                         varImage = valImage.Validate()
                         If Not IsNothing(varImage) Then
                             'Move the image.
@@ -854,7 +832,6 @@ Partial Module modMain
                 vimage.setFileName(ifilename)
                 vimage.setPageNumber(varPageNumber)
                 vimage.setRelativePath(relativeFolder)
-                outimage = New ConversionStorage.Domain.Image()
                 outimage = vimage.Validate()
                 If Not IsNothing(outimage) Then
                     'Move the image.

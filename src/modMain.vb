@@ -469,12 +469,8 @@ Partial Module modMain
     ''' the record type on documents depends on them.
     ''' </summary>
     Public Sub ConvertInstruments(ByVal conSrc As OdbcConnection, ByVal conDest As SqlConnection)
-        Dim dr As OdbcDataReader
         Dim cmdSrc As New OdbcCommand
         Dim cmdDest As New SqlCommand
-        Dim adp As New OdbcDataAdapter
-        Dim dt As New DataTable
-        Dim sDocTypes As String
 
         ' The instrument list has to be loaded before any row is validated, since the validator's
         ' name matching relies on the mappings the notes describe.
