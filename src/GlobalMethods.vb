@@ -198,7 +198,7 @@ Module GlobalMethods
     ''' Copies (replacing or keeping an existing destination file) or moves (replacing it) one image
     ''' file.
     ''' </summary>
-    Public Sub StoreHistoricalIndexImage(ByVal source As String, ByVal destination As String, ByVal mode As CopyOrMoveImage)
+    Public Sub CopyOrMoveFile(ByVal source As String, ByVal destination As String, ByVal mode As CopyOrMoveImage)
         Select Case mode
             Case CopyOrMoveImage.CopyOverwrite
                 File.Copy(source, destination, True)

@@ -54,7 +54,7 @@ Public Class MarriageLicensesValidator
         RecordedDocID = iRecordedDocID
     End Sub
 
-    Public Sub setMarrigeDate(ByVal dMarriageDate As DateTime?)
+    Public Sub setMarriageDate(ByVal dMarriageDate As DateTime?)
         MarriageDate = dMarriageDate
     End Sub
 

@@ -10,13 +10,13 @@ Public Class PartiesValidator
         Grantee = 2
     End Enum
 
-    Private iDocNumber As Integer
+    Private iDocID As Integer
     Private sPartyName As String
     Private tPartyType As PartyType
     Private iSortOrder As Integer
 
-    Public Sub setDocNumber(ByVal DocID As Integer)
-        iDocNumber = DocID
+    Public Sub setDocID(ByVal DocID As Integer)
+        iDocID = DocID
     End Sub
 
     Public Sub setPartyName(ByVal PartyName As String)
@@ -58,14 +58,14 @@ Public Class PartiesValidator
 
     Public Function Validate() As Party
         Dim p As New Party()
-        p.DocumentID = iDocNumber
+        p.DocumentID = iDocID
         p.PartyName = sPartyName
         p.PartyType = tPartyType
         p.SortOrder = iSortOrder
 
         ' A document number of 0 or less yields Nothing instead of an exception, so callers must
         ' check the result.
-        If (iDocNumber > 0) Then
+        If (iDocID > 0) Then
             Return p
         Else
             Return Nothing

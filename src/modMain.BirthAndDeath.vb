@@ -28,15 +28,15 @@ Partial Module modMain
         Dim newDocId As Integer
         Dim retDoc As Document
         Dim valDoc As DocumentsValidator
-        Dim valBD As Domain.BirthAndDeath
+        Dim bdRecord As Domain.BirthAndDeath
         Dim currentDocNumber As String
         Dim fn As String
-        Dim rd As String
+        Dim sText As String
         Dim deptid As Integer
         Dim path As String
         Dim imagedirectory As String
         Dim imageid As String
-        Dim deathDateText As String
+        Dim dateEnteredText As String
         Dim convLog As ConversionLog
 
 
@@ -65,16 +65,16 @@ Partial Module modMain
                     valDoc.setDocNumber(fn)
                 End If
 
-                Dim sDate = String.Empty
+                Dim sValue = String.Empty
                 Dim rDate As DateTime?
                 If Not String.IsNullOrEmpty(birthDateEnteredField) Then
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = GetDataField(dr, birthDateEnteredField)
+                    sValue = GetDataField(dr, birthDateEnteredField)
                     ' The source text is normalised by FormatDateString before cleanDate parses
                     ' it. A failed parse is left for cleanDate to log.
-                    sDate = FormatDateString(sDate)
+                    sValue = FormatDateString(sValue)
 
-                    rDate = Cleaner.cleanDate(sDate, logs, convLog)
+                    rDate = Cleaner.cleanDate(sValue, logs, convLog)
                     valDoc.setRecordingDateTime(rDate)
                 End If
                 If Not String.IsNullOrEmpty(birthCertNumField) Then
@@ -86,31 +86,31 @@ Partial Module modMain
                     valDoc.setFileNumber(fn, currentDocNumber, logs)
                 End If
                 If Not String.IsNullOrEmpty(birthCommentsField) Then
-                    rd = GetDataField(dr, birthCommentsField)
+                    sText = GetDataField(dr, birthCommentsField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    If Not String.IsNullOrEmpty(rd) Then
-                        valDoc.setNotes(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    If Not String.IsNullOrEmpty(sText) Then
+                        valDoc.setNotes(sText)
                     End If
                 End If
                 If Not String.IsNullOrEmpty(birthBookField) Then
-                    sDate = GetDataField(dr, birthBookField)
+                    sValue = GetDataField(dr, birthBookField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
                         ' The book value is also written into the notes with a "DOCUMENT: "
                         ' prefix, and is read again below as the book.
-                        sDate = "DOCUMENT: " & sDate
-                        valDoc.setNotes(sDate)
+                        sValue = "DOCUMENT: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "CERTIFICATE NUMBER: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "CERTIFICATE NUMBER: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 Dim instname = "BIRTH CERTIFICATE"
@@ -122,22 +122,22 @@ Partial Module modMain
                 valDoc.setInstrumentName(conDest, instname, True, logs, convLog)
 
                 If Not String.IsNullOrEmpty(birthBookField) Then
-                    rd = GetDataField(dr, birthBookField)
+                    sText = GetDataField(dr, birthBookField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setBook(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setBook(sText)
                 End If
                 If Not String.IsNullOrEmpty(birthPageField) Then
-                    rd = GetDataField(dr, birthPageField)
+                    sText = GetDataField(dr, birthPageField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setPage(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setPage(sText)
                 End If
                 If Not String.IsNullOrEmpty(birthVolCertField) Then
-                    rd = GetDataField(dr, birthVolCertField)
+                    sText = GetDataField(dr, birthVolCertField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setVolume(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setVolume(sText)
                 End If
 
                 retDoc = valDoc.Validate(logs)
@@ -186,76 +186,76 @@ Partial Module modMain
                 BD.setDocID(newDocId)
                 BD.setRecordType("Birth")
                 If Not String.IsNullOrEmpty(birthSurNameField) Then
-                    sDate = GetDataField(dr, birthSurNameField)
+                    sValue = GetDataField(dr, birthSurNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setLastName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setLastName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(birthFirstNameField) Then
-                    sDate = GetDataField(dr, birthFirstNameField)
+                    sValue = GetDataField(dr, birthFirstNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setFirstName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setFirstName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(birthMiddleNameField) Then
-                    sDate = GetDataField(dr, birthMiddleNameField)
+                    sValue = GetDataField(dr, birthMiddleNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setMiddleName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setMiddleName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(FatherFirstNameField) AndAlso Not String.IsNullOrEmpty(FatherLastNameField) Then
                     ' Father name is taken only when both the first and last name fields are
                     ' configured, and is joined with one space, as in "JOHN SMITH".
-                    sDate = GetDataField(dr, FatherFirstNameField) + " " + GetDataField(dr, FatherLastNameField)
+                    sValue = GetDataField(dr, FatherFirstNameField) + " " + GetDataField(dr, FatherLastNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setFatherName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setFatherName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(motherFirstNameField + " " + motherMiddleNameField + " " + motherLastNameField) Then
-                    sDate = GetDataField(dr, motherFirstNameField) + " " + GetDataField(dr, motherMiddleNameField) + " " + GetDataField(dr, motherLastNameField)
+                    sValue = GetDataField(dr, motherFirstNameField) + " " + GetDataField(dr, motherMiddleNameField) + " " + GetDataField(dr, motherLastNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setMotherName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setMotherName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(birthSexField) Then
-                    sDate = GetDataField(dr, birthSexField)
-                    rd = String.Empty
+                    sValue = GetDataField(dr, birthSexField)
+                    sText = String.Empty
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
                     ' Only an exact "M" or "F" after cleaning maps to a gender; any other value,
                     ' such as "U", stores an empty gender.
-                    If sDate = "M" Then rd = "male" Else If sDate = "F" Then rd = "female"
-                    BD.setGender(rd)
+                    If sValue = "M" Then sText = "male" Else If sValue = "F" Then sText = "female"
+                    BD.setGender(sText)
                 End If
 
                 If Not String.IsNullOrEmpty(birthDOBField) Then
-                    sDate = GetDataField(dr, birthDOBField)
+                    sValue = GetDataField(dr, birthDOBField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
-                    t = Cleaner.cleanDate(sDate, logs, convLog)
+                    t = Cleaner.cleanDate(sValue, logs, convLog)
                     BD.setBirthDate(t)
                 End If
                 If Not String.IsNullOrEmpty(birthDODField) Then
-                    sDate = GetDataField(dr, birthDODField)
+                    sValue = GetDataField(dr, birthDODField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
-                    t = Cleaner.cleanDate(sDate, logs, convLog)
+                    t = Cleaner.cleanDate(sValue, logs, convLog)
                     BD.setDeathDate(t)
                 End If
                 If Not String.IsNullOrEmpty(birthCityField) Then
-                    sDate = GetDataField(dr, birthCityField)
+                    sValue = GetDataField(dr, birthCityField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setCity(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setCity(sValue)
                 End If
                 If Not String.IsNullOrEmpty(birthCountyField) Then
-                    sDate = GetDataField(dr, birthCountyField)
+                    sValue = GetDataField(dr, birthCountyField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setCounty(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setCounty(sValue)
                 End If
-                valBD = BD.Validate
-                DataController.BirthAndDeath.StoreBirthAndDeath(valBD)
+                bdRecord = BD.Validate
+                DataController.BirthAndDeath.StoreBirthAndDeath(bdRecord)
 
                 If Not String.IsNullOrEmpty("BirthCert Number") Then
                     fn = GetDataField(dr, "BirthCert Number")
@@ -271,21 +271,21 @@ Partial Module modMain
                 deptid = GetDepartmentID(conDest, "Death")
                 valDoc.setDepartmentID(deptid)
 
-                Dim sDate As String
+                Dim sValue As String
                 ' Read before any other death field because the fallback doc number below is built
                 ' from it.
                 imageid = Trim(dr("deathno"))
-                deathDateText = String.Empty
-                Dim sDeathdate As Nullable(Of DateTime) = Nothing
+                dateEnteredText = String.Empty
+                Dim dtDateEntered As Nullable(Of DateTime) = Nothing
 
                 If Not String.IsNullOrEmpty(deathDateEnteredField) Then
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    deathDateText = GetDataField(dr, deathDateEnteredField)
+                    dateEnteredText = GetDataField(dr, deathDateEnteredField)
                     ' The text must match "yyyy-MM-dd HH:mm:ss" exactly, with a 24-hour clock as
                     ' in the other sections. Any other text throws FormatException, and the whole
                     ' record ends in the catch block.
-                    sDeathdate = DateTime.ParseExact(deathDateText, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
-                    valDoc.setRecordingDateTime(sDeathdate)
+                    dtDateEntered = DateTime.ParseExact(dateEnteredText, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+                    valDoc.setRecordingDateTime(dtDateEntered)
                 End If
 
                 If Not String.IsNullOrEmpty(deathCertNumField) Then
@@ -311,7 +311,7 @@ Partial Module modMain
                         ' IndexOf returns -1 and Substring throws. In this branch curDoc and
                         ' currentDocNumber stay empty, so the conversion key and logs carry an
                         ' empty source id.
-                        fn = Trim(deathDateText.Substring(0, deathDateText.IndexOf(" "))) + "-" + imageid
+                        fn = Trim(dateEnteredText.Substring(0, dateEnteredText.IndexOf(" "))) + "-" + imageid
 
                         Dim newLog As ConversionLog = (New ConversionLog With {
                                                        .DocID = 0,
@@ -329,11 +329,11 @@ Partial Module modMain
 
 
                 If Not String.IsNullOrEmpty(deathCommentsField) Then
-                    rd = GetDataField(dr, deathCommentsField)
+                    sText = GetDataField(dr, deathCommentsField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    If Not String.IsNullOrEmpty(rd) Then
-                        valDoc.setNotes(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    If Not String.IsNullOrEmpty(sText) Then
+                        valDoc.setNotes(sText)
                     End If
                 End If
 
@@ -345,75 +345,75 @@ Partial Module modMain
                     valDoc.setPages(countAsInt)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "DOCUMENT: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "DOCUMENT: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Place of Death: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Place of Death: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Cemetery: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Cemetery: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Plot: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Plot: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Occupation: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Occupation: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Address: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Address: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Informant: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Informant: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        sDate = "Maiden Name: " & sDate
-                        valDoc.setNotes(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        sValue = "Maiden Name: " & sValue
+                        valDoc.setNotes(sValue)
                     End If
                 End If
 
@@ -423,22 +423,22 @@ Partial Module modMain
 
 
                 If Not String.IsNullOrEmpty("bookreel") Then
-                    rd = GetDataField(dr, "bookreel")
+                    sText = GetDataField(dr, "bookreel")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setBook(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setBook(sText)
                 End If
                 If Not String.IsNullOrEmpty("pageframe") Then
-                    rd = GetDataField(dr, "pageframe")
+                    sText = GetDataField(dr, "pageframe")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setPage(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setPage(sText)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    rd = GetDataField(dr, "")
+                    sText = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    rd = Cleaner.cleanText(rd, logs, convLog)
-                    valDoc.setVolume(rd)
+                    sText = Cleaner.cleanText(sText, logs, convLog)
+                    valDoc.setVolume(sText)
                 End If
 
                 retDoc = valDoc.Validate(logs)
@@ -478,83 +478,83 @@ Partial Module modMain
                 BD.setDocID(newDocId)
                 BD.setRecordType("Death")
                 If Not String.IsNullOrEmpty(deathLastNameField) Then
-                    sDate = GetDataField(dr, deathLastNameField)
+                    sValue = GetDataField(dr, deathLastNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setLastName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setLastName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(deathFirstNameField) Then
-                    sDate = GetDataField(dr, deathFirstNameField)
+                    sValue = GetDataField(dr, deathFirstNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setFirstName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setFirstName(sValue)
                 End If
                 If Not String.IsNullOrEmpty(deathMiddleNameField) Then
-                    sDate = GetDataField(dr, deathMiddleNameField)
+                    sValue = GetDataField(dr, deathMiddleNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setMiddleName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setMiddleName(sValue)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setFatherName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setFatherName(sValue)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setMotherName(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setMotherName(sValue)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
-                    rd = String.Empty
+                    sValue = GetDataField(dr, "")
+                    sText = String.Empty
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If sDate = "M" Then rd = "male" Else If sDate = "F" Then rd = "female"
-                    BD.setGender(rd)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If sValue = "M" Then sText = "male" Else If sValue = "F" Then sText = "female"
+                    BD.setGender(sText)
                 End If
                 If Not String.IsNullOrEmpty(deathSSNField) Then
-                    sDate = GetDataField(dr, deathSSNField)
+                    sValue = GetDataField(dr, deathSSNField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     ' Dashes are stripped before cleaning, so "123-45-6789" is stored as
                     ' "123456789". An empty result leaves the SSN unset.
-                    sDate = sDate.Replace("-", "")
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    If Not String.IsNullOrEmpty(sDate) Then
-                        BD.setSSN(sDate)
+                    sValue = sValue.Replace("-", "")
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    If Not String.IsNullOrEmpty(sValue) Then
+                        BD.setSSN(sValue)
                     End If
                 End If
 
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
-                    t = Cleaner.cleanDate(sDate, logs, convLog)
+                    t = Cleaner.cleanDate(sValue, logs, convLog)
                     BD.setBirthDate(t)
                 End If
                 If Not String.IsNullOrEmpty(deathDODField) Then
-                    sDate = GetDataField(dr, deathDODField)
+                    sValue = GetDataField(dr, deathDODField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
-                    t = Cleaner.cleanDate(sDate, logs, convLog)
+                    t = Cleaner.cleanDate(sValue, logs, convLog)
                     BD.setDeathDate(t)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setCity(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setCity(sValue)
                 End If
                 If Not String.IsNullOrEmpty("") Then
-                    sDate = GetDataField(dr, "")
+                    sValue = GetDataField(dr, "")
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
-                    sDate = Cleaner.cleanText(sDate, logs, convLog)
-                    BD.setCounty(sDate)
+                    sValue = Cleaner.cleanText(sValue, logs, convLog)
+                    BD.setCounty(sValue)
                 End If
-                valBD = BD.Validate
-                DataController.BirthAndDeath.StoreBirthAndDeath(valBD)
+                bdRecord = BD.Validate
+                DataController.BirthAndDeath.StoreBirthAndDeath(bdRecord)
 
                 'Any images
                 path = frmMain.txtSrcImages.Text
@@ -569,11 +569,11 @@ Partial Module modMain
                     imagedirectory = imagedirectory.Replace("\\192.168.1.5\", path)
                 End If
                 If Not String.IsNullOrEmpty("deathno") Then
-                    sDate = GetDataField(dr, "deathno")
-                    If Not String.IsNullOrEmpty(sDate) Then
+                    sValue = GetDataField(dr, "deathno")
+                    If Not String.IsNullOrEmpty(sValue) Then
                         ' Images are linked only when the source row has a death number, and they
                         ' attach to newDocId, which is 0 if the document insert failed.
-                        ProcessBDImages(conDest, newDocId, imagedirectory, sDate)
+                        ProcessBDImages(conDest, newDocId, imagedirectory, sValue)
                     End If
 
                 End If

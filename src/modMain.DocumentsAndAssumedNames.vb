@@ -288,7 +288,7 @@ Partial Module modMain
         ' When the source image is missing, nothing is copied or stored and no log entry is
         ' written.
         If IO.File.Exists(srcRoot & srcFolder & imageName) Then
-            GlobalMethods.StoreHistoricalIndexImage(srcRoot & srcFolder & imageName, destPath & "\" & newFileName, copyMode)
+            GlobalMethods.CopyOrMoveFile(srcRoot & srcFolder & imageName, destPath & "\" & newFileName, copyMode)
             imgValidator.setIndexListingID(folderID)
             imgValidator.setFileName(newFileName)
             imgValidator.setRelativePath(relativePath)
@@ -330,12 +330,12 @@ Partial Module modMain
         dr = cmdSrc.ExecuteReader
 
         While dr.Read
-            Dim dblOld As String = GetDataField(dr, "old")
-            Dim dblNew As String = GetDataField(dr, "new")
+            Dim oldName As String = GetDataField(dr, "old")
+            Dim newName As String = GetDataField(dr, "new")
             ' Add throws on a repeated "old" value, and nothing in this method catches it. One
             ' duplicate in the mapping file therefore stops the whole document run before any
             ' document is read.
-            instMap.Add(dblOld, dblNew)
+            instMap.Add(oldName, newName)
         End While
 
         dr.Close()
@@ -374,7 +374,7 @@ Partial Module modMain
 
         Dim validator As New DocumentsValidator
         Dim docId As Integer = 0
-        Dim accountCode As String
+        Dim oldPublicID As String
         Dim book As String
         Dim returnCity As String
         Dim returnName As String
@@ -382,14 +382,14 @@ Partial Module modMain
         Dim sDocNumber As String
         Dim instrumentDate As String
         Dim fileDate As String
-        Dim sDocInstrumentDate As Date
-        Dim sDateFiled As Date
+        Dim dtInstrumentDate As Date
+        Dim dtDateFiled As Date
         Dim sPage As String
         Dim instrumentname As String
         Dim imgFileName As String
         Dim newDocNumber As String
 
-        Dim p As String
+        Dim sPages As String
         Dim returnState As String
         Dim returnZip As String
 
@@ -409,11 +409,11 @@ Partial Module modMain
             returnCity = GetDataField(dr, "city")
             returnState = GetDataField(dr, "state")
             returnZip = GetDataField(dr, "zip")
-            p = GetDataField(dr, deathPageCountField)
+            sPages = GetDataField(dr, deathPageCountField)
             instrumentname = GetDataField(dr, "style")
             book = GetDataField(dr, "bookreel")
             sPage = GetDataField(dr, "pageframe")
-            accountCode = GetDataField(dr, "publicidold")
+            oldPublicID = GetDataField(dr, "publicidold")
 
             setDepartmentID(validator, conDest)
 
@@ -424,8 +424,8 @@ Partial Module modMain
             ' publicidold "123" becomes "2015-000123".
             If sDocNumber.EndsWith("0000000") Then
                 sDocNumber = sDocNumber.Substring(0, 4)
-                accountCode = accountCode.PadLeft(6, "0"c)
-                newDocNumber = String.Format("{0}-{1}", sDocNumber, accountCode)
+                oldPublicID = oldPublicID.PadLeft(6, "0"c)
+                newDocNumber = String.Format("{0}-{1}", sDocNumber, oldPublicID)
             Else
                 ' Otherwise the character at index 4 is dropped and the six after it are kept, so
                 ' "20151001234" becomes "2015-001234". A number shorter than eleven characters
@@ -441,10 +441,10 @@ Partial Module modMain
             validator.setDocNumber(newDocNumber)
             ' ParseExact accepts only this exact layout. Any other date text throws
             ' FormatException, and the record is logged and skipped.
-            sDocInstrumentDate = Date.ParseExact(instrumentDate, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
-            validator.setDocumentDate(sDocInstrumentDate, True, logs, clog) 'set Date
-            sDateFiled = Date.ParseExact(fileDate, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
-            validator.setRecordingDateTime(sDateFiled, True, logs, clog) 'set Date
+            dtInstrumentDate = Date.ParseExact(instrumentDate, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+            validator.setDocumentDate(dtInstrumentDate, True, logs, clog) 'set Date
+            dtDateFiled = Date.ParseExact(fileDate, "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+            validator.setRecordingDateTime(dtDateFiled, True, logs, clog) 'set Date
             validator.setReturnTo(returnName)
             validator.setReturnAdd1(returnAdd)
             validator.setReturnCity(returnCity)
@@ -457,7 +457,7 @@ Partial Module modMain
 
             ' Appending "" keeps Val from receiving Nothing. Val reads leading digits and gives 0
             ' for text without them, so "3" gives 3 and "" gives 0.
-            Dim pgs As Integer = CInt(Val(p & ""))
+            Dim pgs As Integer = CInt(Val(sPages & ""))
             validator.setPages(pgs)
 
             ' Item throws KeyNotFoundException when the style has no row in Instrument
@@ -649,7 +649,7 @@ Partial Module modMain
                 recDate = Cleaner.cleanDate(GetDataField(dr, assumedNamesRecordDateField), logs, clog())
                 validator.setRecordingDateTime(If(recDate, DateValue(defaultRecordDate)), True, logs, clog())
                 validator.setInstrumentCode(con, assumedNameDocTypeCode, True, logs, clog())
-                validator.setBook(txt(assumedNamesBookRealField))
+                validator.setBook(txt(assumedNamesBookReelField))
                 validator.setPage(txt(assumedNamesPageFrameField))
                 validator.setPages(CInt(Val(txt(assumedNamesNumPagesField) & "")))
 
@@ -706,7 +706,7 @@ Partial Module modMain
 
         If String.IsNullOrEmpty(name) Then Exit Sub
         iPartySort += 1
-        party.setDocNumber(iLastDocID)
+        party.setDocID(iLastDocID)
         party.setPartyName(name, True, logs, clog())
         party.setPartyType(type)
         party.setSortOrder(iPartySort)

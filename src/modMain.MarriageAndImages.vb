@@ -45,7 +45,7 @@ Partial Module modMain
             Dim varDocNumber As String
             Dim partyValidator As MarriagePartiesValidator
             Dim varPartyName As String
-            Dim outparty2 As ConversionStorage.Domain.MarriageParty
+            Dim outparty1 As ConversionStorage.Domain.MarriageParty
             Dim varLicenseID As Integer
             Dim partyValidator1 As MarriagePartiesValidator
             Dim varImageRootPath As String
@@ -63,7 +63,7 @@ Partial Module modMain
             Dim outdateapp As Date?
             Dim varImageKey As String
             Dim varLicenseNumber As String
-            Dim varLicenseDate As String
+            Dim varMarriageDate As String
             Dim varDepartment As String
             Dim varBookReel As String
             Dim varPageFrame As String
@@ -173,11 +173,11 @@ Partial Module modMain
 
             'marriageDate
             If Not String.IsNullOrEmpty(marriageDateField) Then
-                varLicenseDate = GetDataField(dr, marriageDateField)
+                varMarriageDate = GetDataField(dr, marriageDateField)
                 ' The marriage date is date-only, unlike the application date above, which
                 ' includes a time.
-                outdate = Date.ParseExact(varLicenseDate, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
-                licenseValidator.setMarrigeDate(outdate)
+                outdate = Date.ParseExact(varMarriageDate, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
+                licenseValidator.setMarriageDate(outdate)
             End If
 
             'IssuedBy
@@ -339,9 +339,9 @@ Partial Module modMain
                 partyValidator.setProofDescription(varProofDoc)
             End If
 
-            Dim param2 As ConversionStorage.Domain.MarriageParty
-            param2 = partyValidator.Validate()
-            partyList.Add(param2)
+            Dim outparty2 As ConversionStorage.Domain.MarriageParty
+            outparty2 = partyValidator.Validate()
+            partyList.Add(outparty2)
             ConversionStorage.DataController.MarriageParty.StoreMarriageParties(partyList)
 
             ' The list is cleared so the party 1 store call below does not write party 2 a second
@@ -353,7 +353,7 @@ Partial Module modMain
                 ' Name parts are used without a Nothing guard. A Nothing part throws here, and the
                 ' Catch then skips party 1 and images. The document, license and party 2 rows stay
                 ' written.
-                varPartyName = param2.LastName.ToUpper() + " " + param2.FirstName.ToUpper() + " " + param2.MiddleName.ToUpper()
+                varPartyName = outparty2.LastName.ToUpper() + " " + outparty2.FirstName.ToUpper() + " " + outparty2.MiddleName.ToUpper()
 
                 ' Trim removes only the outer spaces left by empty name parts. For example, "SMITH
                 ' ANN " becomes "SMITH ANN".
@@ -468,14 +468,14 @@ Partial Module modMain
                 partyValidator1.setProofDescription(varProofDoc)
             End If
 
-            outparty2 = partyValidator1.Validate()
-            partyList.Add(outparty2)
+            outparty1 = partyValidator1.Validate()
+            partyList.Add(outparty1)
             ConversionStorage.DataController.MarriageParty.StoreMarriageParties(partyList)
 
             If varDocID > 0 Then
                 ' MiddleName is guarded against Nothing but Suffix is not. An empty middle name
                 ' leaves an inner double space that Trim keeps. For example, "DOE JOHN  JR".
-                varPartyName = outparty2.LastName.ToUpper() + " " + outparty2.FirstName.ToUpper() + " " + If(outparty2.MiddleName, String.Empty).ToUpper() + " " + outparty2.Suffix.ToUpper()
+                varPartyName = outparty1.LastName.ToUpper() + " " + outparty1.FirstName.ToUpper() + " " + If(outparty1.MiddleName, String.Empty).ToUpper() + " " + outparty1.Suffix.ToUpper()
 
                 Dim party1 As New Party() With {.DocumentID = varDocID, .PartyName = Trim(varPartyName), .PartyType = 1, .SortOrder = 1}
                 Parties.StoreParty(party1)
@@ -541,9 +541,9 @@ Partial Module modMain
         Dim resPath As String
         Dim srcPath = frmMain.txtSrcImages.Text + ""
         ' A backslash is appended only to a non-empty path, so an empty source path stays empty.
-        Dim varpath As Boolean = Not (String.IsNullOrEmpty(srcPath) OrElse srcPath.EndsWith("\"))
+        Dim addSlash As Boolean = Not (String.IsNullOrEmpty(srcPath) OrElse srcPath.EndsWith("\"))
 
-        If varpath = True Then
+        If addSlash = True Then
             srcPath += "\"
         End If
 
@@ -861,7 +861,7 @@ Partial Module modMain
         Dim destination As String = destinationFolder & "\" & image.FileName
 
         IO.Directory.CreateDirectory(destinationFolder)
-        GlobalMethods.StoreHistoricalIndexImage(sourceFolder & sourceFile, destination, mode)
+        GlobalMethods.CopyOrMoveFile(sourceFolder & sourceFile, destination, mode)
         ConversionStorage.DataController.Images.StoreImage(image)
     End Sub
 

@@ -205,7 +205,7 @@ Partial Module modMain
     Private Const marriageCeremonyCountyField As String = "county"
     Private Const marriageCeremonyStateField As String = ""
     Private Const marriageReturnedDateField As String = ""
-    Private Const marriageRetunedByField As String = ""
+    Private Const marriageReturnedByField As String = ""
     ''' <summary>
     ''' Residence data comes from two places: a street column and a CSZ column, plus separate city,
     ''' state and zip columns below. Keep all of them pointing at the same address in the export.
@@ -252,7 +252,7 @@ Partial Module modMain
     ''' Place of birth and birth state both read mbirthstate, so remapping one of them without the
     ''' other makes the two values differ.
     ''' </summary>
-    Private Const marriageParty1POBFields As String = "mbirthstate"
+    Private Const marriageParty1POBField As String = "mbirthstate"
     Private Const marriageParty1DOBField As String = "mdob"
     Private Const marriageParty1BirthPlaceField As String = "mbirth"
     Private Const marriageParty1BirthCityField As String = "mbirthcity"
@@ -396,7 +396,7 @@ Partial Module modMain
     Private Const assumedNameDocTypeCode As String = "ASN"
     Private Const assumedNameLicTypeCode As String = "LicenseTypeCode"
     Private Const assumedNamesRecordDateField As String = "FilingDate"
-    Private Const assumedNamesBookRealField As String = "BookReel"
+    Private Const assumedNamesBookReelField As String = "BookReel"
     Private Const assumedNamesPageFrameField As String = "PageFrame"
     Private Const assumedNamesSwornDateField As String = "SwornDate"
     Private Const assumedNamesDeputyField As String = "Deputy"
@@ -485,7 +485,7 @@ Partial Module modMain
     ''' the result is stored, and then any log entries for the row are written. InsertInstrument
     ''' runs whether or not the validator added log entries, so logged rows are still stored.
     ''' </summary>
-    Private Sub PrecessInstruments(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection)
+    Private Sub ProcessInstruments(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection)
         ' A new list for each call, so each row's log entries are stored separately and never mix
         ' with another row's.
         Dim logList As New List(Of ConversionLog)

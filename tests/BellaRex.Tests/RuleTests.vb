@@ -224,7 +224,7 @@ Public Class RuleTests
         Assert.Equal({name, New String("p"c, 70)}, {Assert.Single(logs).OriginalValue, logs(0).NewValue})
         Assert.Throws(Of ArgumentException)(Sub() v.setSortOrder(0))
         Assert.Null(v.Validate())
-        v.setDocNumber(3)
+        v.setDocID(3)
         Assert.Equal(New String("p"c, 70), v.Validate().PartyName)
     End Sub
 
