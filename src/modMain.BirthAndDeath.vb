@@ -274,7 +274,7 @@ Partial Module modMain
                 Dim sValue As String
                 ' Read before any other death field because the fallback doc number below is built
                 ' from it.
-                imageid = Trim(dr("deathno"))
+                imageid = Trim(dr(deathImageKeyField))
                 dateEnteredText = String.Empty
                 Dim dtDateEntered As Nullable(Of DateTime) = Nothing
 
@@ -353,8 +353,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathPlaceField) Then
+                    sValue = GetDataField(dr, deathPlaceField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -362,8 +362,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathCemetaryField) Then
+                    sValue = GetDataField(dr, deathCemetaryField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -371,8 +371,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathPlotField) Then
+                    sValue = GetDataField(dr, deathPlotField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -380,8 +380,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathOccupationField) Then
+                    sValue = GetDataField(dr, deathOccupationField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -389,8 +389,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathAddressField) Then
+                    sValue = GetDataField(dr, deathAddressField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -398,8 +398,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathInformantField) Then
+                    sValue = GetDataField(dr, deathInformantField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -407,8 +407,8 @@ Partial Module modMain
                         valDoc.setNotes(sValue)
                     End If
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathMaidenNameField) Then
+                    sValue = GetDataField(dr, deathMaidenNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     If Not String.IsNullOrEmpty(sValue) Then
@@ -422,20 +422,20 @@ Partial Module modMain
                 valDoc.setInstrumentName(conDest, instname, True, logs, convLog)
 
 
-                If Not String.IsNullOrEmpty("bookreel") Then
-                    sText = GetDataField(dr, "bookreel")
+                If Not String.IsNullOrEmpty(deathBookField) Then
+                    sText = GetDataField(dr, deathBookField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sText = Cleaner.cleanText(sText, logs, convLog)
                     valDoc.setBook(sText)
                 End If
-                If Not String.IsNullOrEmpty("pageframe") Then
-                    sText = GetDataField(dr, "pageframe")
+                If Not String.IsNullOrEmpty(deathPageField) Then
+                    sText = GetDataField(dr, deathPageField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sText = Cleaner.cleanText(sText, logs, convLog)
                     valDoc.setPage(sText)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sText = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathVolCertField) Then
+                    sText = GetDataField(dr, deathVolCertField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sText = Cleaner.cleanText(sText, logs, convLog)
                     valDoc.setVolume(sText)
@@ -495,20 +495,20 @@ Partial Module modMain
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     BD.setMiddleName(sValue)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathFatherNameField) Then
+                    sValue = GetDataField(dr, deathFatherNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     BD.setFatherName(sValue)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathMotherNameField) Then
+                    sValue = GetDataField(dr, deathMotherNameField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     BD.setMotherName(sValue)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathSexField) Then
+                    sValue = GetDataField(dr, deathSexField)
                     sText = String.Empty
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
@@ -527,8 +527,8 @@ Partial Module modMain
                     End If
                 End If
 
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathDOBField) Then
+                    sValue = GetDataField(dr, deathDOBField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     Dim t As Nullable(Of DateTime) = Nothing
                     t = Cleaner.cleanDate(sValue, logs, convLog)
@@ -541,14 +541,14 @@ Partial Module modMain
                     t = Cleaner.cleanDate(sValue, logs, convLog)
                     BD.setDeathDate(t)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathCityField) Then
+                    sValue = GetDataField(dr, deathCityField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     BD.setCity(sValue)
                 End If
-                If Not String.IsNullOrEmpty("") Then
-                    sValue = GetDataField(dr, "")
+                If Not String.IsNullOrEmpty(deathCountyField) Then
+                    sValue = GetDataField(dr, deathCountyField)
                     convLog = New ConversionLog() With {.DocNumber = currentDocNumber, .ConversionSection = ConversionSections.Documents.ToString}
                     sValue = Cleaner.cleanText(sValue, logs, convLog)
                     BD.setCounty(sValue)
@@ -562,14 +562,14 @@ Partial Module modMain
                 ' swapped for it, the remaining subfolders join onto it.
                 If Not path.EndsWith("\") Then path = path & "\"
 
-                If Not String.IsNullOrEmpty("imagedirectory") Then
-                    imagedirectory = GetDataField(dr, "imagedirectory")
+                If Not String.IsNullOrEmpty(deathImagePathField) Then
+                    imagedirectory = GetDataField(dr, deathImagePathField)
                     ' The source stores image paths on a network share; the share prefix is
                     ' rewritten to the image root chosen on the form.
                     imagedirectory = imagedirectory.Replace("\\192.168.1.5\", path)
                 End If
-                If Not String.IsNullOrEmpty("deathno") Then
-                    sValue = GetDataField(dr, "deathno")
+                If Not String.IsNullOrEmpty(deathImageKeyField) Then
+                    sValue = GetDataField(dr, deathImageKeyField)
                     If Not String.IsNullOrEmpty(sValue) Then
                         ' Images are linked only when the source row has a death number, and they
                         ' attach to newDocId, which is 0 if the document insert failed.

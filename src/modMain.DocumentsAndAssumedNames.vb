@@ -183,13 +183,13 @@ Partial Module modMain
         Dim childListing As Domain.HistoricalIndexListing
         Dim img As Domain.HistoricalIndexImage
 
-        If Not String.IsNullOrEmpty("") Then
-            If Not IsDBNull(dr("")) Then folder1 = Trim(CStr(dr("")))
+        If Not String.IsNullOrEmpty(sHIListingNameFromField) Then
+            If Not IsDBNull(dr(sHIListingNameFromField)) Then folder1 = Trim(CStr(dr(sHIListingNameFromField)))
         End If
 
         folder2 = String.Empty
-        If Not String.IsNullOrEmpty("") Then
-            If Not IsDBNull(dr("")) Then folder2 = Trim(CStr(dr("")))
+        If Not String.IsNullOrEmpty(sHIListingNameToField) Then
+            If Not IsDBNull(dr(sHIListingNameToField)) Then folder2 = Trim(CStr(dr(sHIListingNameToField)))
         End If
 
         ' Equal names collapse to one, and two different non-empty names join as "A - B". If only
@@ -201,7 +201,7 @@ Partial Module modMain
         End If
 
         srcFolder = String.Empty
-        If Not IsDBNull(dr("")) Then srcFolder = Trim(CStr(dr("")))
+        If Not IsDBNull(dr(sHIImagePathField)) Then srcFolder = Trim(CStr(dr(sHIImagePathField)))
         ' The trailing backslash makes srcFolder & folderPath join with a separator, so the split
         ' below ends each part cleanly.
         If Not srcFolder.EndsWith("\") Then srcFolder &= "\"
@@ -275,11 +275,11 @@ Partial Module modMain
         destPath = CStr(cmdDest.ExecuteScalar() & "\Images\")
 
         imageName = String.Empty
-        If Not IsDBNull(dr("")) Then imageName = Trim(CStr(dr("")))
+        If Not IsDBNull(dr(sHIFileNameField)) Then imageName = Trim(CStr(dr(sHIFileNameField)))
 
         pageNumber = 0
         ' Non-numeric page text gives 0.
-        If Not IsDBNull(dr("")) Then pageNumber = CInt(Val(dr("") & ""))
+        If Not IsDBNull(dr(sHIPageNumberField)) Then pageNumber = CInt(Val(dr(sHIPageNumberField) & ""))
 
         destPath &= relativePath
         ' CreateDirectory also creates any missing parent folders.
@@ -582,7 +582,7 @@ Partial Module modMain
         Dim SQL As String
         Dim ttlRecs As Integer = 0
 
-        SQL = "SELECT * FROM allAN.csv"
+        SQL = "SELECT * FROM " & assumedNamesTable
 
         cmdSrc.CommandText = SQL
 

@@ -166,7 +166,7 @@ Partial Module modMain
        Dim sSQL As String
        Dim lTotalRecords As Integer = 0
 
-       sSQL = "SELECT * FROM allbirth.csv"
+       sSQL = "SELECT * FROM " & birthTable
        cmdSrc.CommandText = sSQL
        daSource.SelectCommand = cmdSrc
        daSource.Fill(dSource)
@@ -203,7 +203,7 @@ Partial Module modMain
        Dim sSQL As String
        Dim lTotalRecords As Integer = 0
 
-       sSQL = "SELECT * FROM alldeath.csv"
+       sSQL = "SELECT * FROM " & deathTable
        cmdSrc.CommandText = sSQL
        daSource.SelectCommand = cmdSrc
        daSource.Fill(dSource)

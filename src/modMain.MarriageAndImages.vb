@@ -124,16 +124,16 @@ Partial Module modMain
 
             docValidator.setInstrumentName(conDest, "Marriage License", False, Nothing, Nothing)
 
-            ' The literal is never empty, so this column is always read and must exist in the
+            ' The field name is set, so this column is always read and must exist in the
             ' export.
-            If Not String.IsNullOrEmpty("bookreel") Then
-                varBookReel = GetDataField(dr, "bookreel")
+            If Not String.IsNullOrEmpty(marriageBookField) Then
+                varBookReel = GetDataField(dr, marriageBookField)
                 docValidator.setBook(varBookReel)
             End If
-            ' The literal is never empty, so this column is always read and must exist in the
+            ' The field name is set, so this column is always read and must exist in the
             ' export.
-            If Not String.IsNullOrEmpty("pageframe") Then
-                varPageFrame = GetDataField(dr, "pageframe")
+            If Not String.IsNullOrEmpty(marriagePageField) Then
+                varPageFrame = GetDataField(dr, marriagePageField)
                 docValidator.setPage(varPageFrame)
             End If
             Dim doc As Document = docValidator.Validate(ls)
@@ -280,8 +280,8 @@ Partial Module modMain
             End If
 
             'B_State
-            If Not String.IsNullOrEmpty("wbirthstate") Then
-                varState = GetDataField(dr, "wbirthstate")
+            If Not String.IsNullOrEmpty(marriageParty2POBField) Then
+                varState = GetDataField(dr, marriageParty2POBField)
                 partyValidator.setPOB(varState, conDest)
             End If
 
@@ -409,8 +409,8 @@ Partial Module modMain
             End If
 
             'B_State
-            If Not String.IsNullOrEmpty("mbirthstate") Then
-                varState = GetDataField(dr, "mbirthstate")
+            If Not String.IsNullOrEmpty(marriageParty1POBField) Then
+                varState = GetDataField(dr, marriageParty1POBField)
                 partyValidator1.setPOB(varState, conDest)
             End If
 
@@ -489,7 +489,7 @@ Partial Module modMain
             End If
 
             'Images
-            varImageRootPath = GetDataField(dr, "imagedirectory")
+            varImageRootPath = GetDataField(dr, marriageImagePathField)
             ' The network share prefix recorded in the export is swapped for the local source
             ' images folder.
             varImageRootPath = varImageRootPath.Replace("\\192.168.1.5\", varSrcPath)
@@ -682,7 +682,7 @@ Partial Module modMain
             If Not srcImagePath.EndsWith("\") Then
                 srcImagePath = srcImagePath + "\"
             End If
-            Dim varRelativePath As String = GetDataField(dr, "imagedirectory")
+            Dim varRelativePath As String = GetDataField(dr, sImagePathField)
             varRelativePath = varRelativePath.Replace("\\192.168.1.5\", srcImagePath)
 
             Dim varMultiPageTiff As String = String.Empty

@@ -203,7 +203,7 @@ Module modMain
         sub_name = GetDataField(dr, "subdivision")
         subs.setSubdivisionName(sub_name)
 
-        sub_code = GetDataField(dr, "")
+        sub_code = GetDataField(dr, subdivCodeField)
         subs.setSubdivisionCode(sub_code)
 
         ' Validate returns the domain object that gets stored. Whatever it throws is not caught in

@@ -494,7 +494,7 @@ Partial Module modMain
         Dim iVal As New InstrumentsValidator
 
 
-        Dim InstrumentName As String = GlobalMethods.GetDataField(dr, "")
+        Dim InstrumentName As String = GlobalMethods.GetDataField(dr, instrumentNameField)
         ' The validator appends its findings to this caller-owned list, which is why the list is
         ' checked after Validate returns.
         iVal.setInstrumentName(InstrumentName, logList)
