@@ -272,7 +272,7 @@ Partial Module modMain
         SQL = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
         cmdDest.CommandText = SQL
         ' Images go under the destination's resource_path, then "\Images\", then relativePath.
-        destPath = CStr(cmdDest.ExecuteScalar() & "\Images\")
+        destPath = cmdDest.ExecuteScalar() & "\Images\"
 
         imageName = String.Empty
         If Not IsDBNull(dr(sHIFileNameField)) Then imageName = Trim(CStr(dr(sHIFileNameField)))
